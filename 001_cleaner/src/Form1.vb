@@ -197,9 +197,9 @@ Public Class Form1
                 My.Computer.FileSystem.DeleteDirectory(szInstallFolder, FileIO.DeleteDirectoryOption.DeleteAllContents)
             Catch : End Try
 
-            ' Delete Tortetro folder if it exists and is empty
+            ' Delete the install folder's parent, the Tortetro folder, if it exists and is empty
             Dim szGSFolder As String = szInstallFolder.Substring(0, szInstallFolder.Length - 1)
-            szGSFolder = szGSFolder.Substring(0, szGSFolder.LastIndexOf("\") + 1) & "Tortetro"
+            szGSFolder = szGSFolder.Substring(0, szGSFolder.LastIndexOf(IO.Path.DirectorySeparatorChar))
             If My.Computer.FileSystem.DirectoryExists(szGSFolder) Then
                 Dim diGSFolder As IO.DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(szGSFolder)
                 ' Only subfolders are counted here. Loose files are caught by
@@ -291,7 +291,7 @@ Public Class Form1
         szDirectory = My.Computer.FileSystem.SpecialDirectories.Desktop
         ' The trailing backslash is added only when it is absent, so the path never gets a doubled
         ' separator.
-        If Not szDirectory.EndsWith("\") Then szDirectory = szDirectory & "\"
+        If Not szDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then szDirectory = szDirectory & IO.Path.DirectorySeparatorChar
         szDirectory = szDirectory & "WSia.lnk"
         If My.Computer.FileSystem.FileExists(szDirectory) Then
             Try
@@ -302,7 +302,7 @@ Public Class Form1
 
         ' Delete Start menu folder.
         szDirectory = My.Computer.FileSystem.SpecialDirectories.Programs
-        If Not szDirectory.EndsWith("\") Then szDirectory = szDirectory & "\"
+        If Not szDirectory.EndsWith(IO.Path.DirectorySeparatorChar) Then szDirectory = szDirectory & IO.Path.DirectorySeparatorChar
         szDirectory = szDirectory & "WSia"
         If My.Computer.FileSystem.DirectoryExists(szDirectory) Then
             Try

@@ -86,8 +86,8 @@ Imports IWshRuntimeLibrary
         ' Check to see if there is old short cut and update it
         szStartMenuPrograms = My.Computer.FileSystem.SpecialDirectories.Programs
 
-        If Not (szStartMenuPrograms.EndsWith("\")) Then
-            szStartMenuPrograms &= "\"
+        If Not (szStartMenuPrograms.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+            szStartMenuPrograms &= IO.Path.DirectorySeparatorChar
         End If
 
         ' The Start menu folder path gets no trailing backslash, because the shortcut path below
@@ -95,10 +95,10 @@ Imports IWshRuntimeLibrary
         szStartMenuPrograms &= "Windows Search Index Analyzer"
 
         'Delete possible existing link with name "Windows Search Index Analyzer"
-        If (My.Computer.FileSystem.FileExists(szStartMenuPrograms & "\" & "Windows Search Index Analyzer.lnk")) Then
+        If (My.Computer.FileSystem.FileExists(szStartMenuPrograms & IO.Path.DirectorySeparatorChar & "Windows Search Index Analyzer.lnk")) Then
             ' The Start menu shortcut is only refreshed. It is recreated only when an old one
             ' existed, and CreateShortCut returns False if the folder is gone.
-            My.Computer.FileSystem.DeleteFile(szStartMenuPrograms & "\" & "Windows Search Index Analyzer.lnk")
+            My.Computer.FileSystem.DeleteFile(szStartMenuPrograms & IO.Path.DirectorySeparatorChar & "Windows Search Index Analyzer.lnk")
             Try
                 Dim bF As Boolean
                 bF = CreateShortCut("Windows Search Index Analyzer", szStartMenuPrograms _
@@ -187,7 +187,7 @@ Imports IWshRuntimeLibrary
             regKey.Close()
             ' Strip the trailing backslash so later appends give one separator, for example
             ' "C:\Data\" becomes "C:\Data".
-            If g_szAppData.EndsWith("\") Then
+            If g_szAppData.EndsWith(IO.Path.DirectorySeparatorChar) Then
                 g_szAppData = g_szAppData.Substring(0, g_szAppData.Length - 1)
             End If
         Catch
@@ -195,12 +195,12 @@ Imports IWshRuntimeLibrary
 
 
         szDeskTop = My.Computer.FileSystem.SpecialDirectories.Desktop
-        If Not (szDeskTop.EndsWith("\")) Then
-            szDeskTop &= "\"
+        If Not (szDeskTop.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+            szDeskTop &= IO.Path.DirectorySeparatorChar
         End If
         'Delete desktop shortcut if still exist
-        If (My.Computer.FileSystem.FileExists(szDeskTop & "\" & "WSia.lnk")) Then
-            My.Computer.FileSystem.DeleteFile(szDeskTop & "\" & "WSia.lnk")
+        If (My.Computer.FileSystem.FileExists(szDeskTop & IO.Path.DirectorySeparatorChar & "WSia.lnk")) Then
+            My.Computer.FileSystem.DeleteFile(szDeskTop & IO.Path.DirectorySeparatorChar & "WSia.lnk")
         End If
 
         Try
@@ -229,7 +229,7 @@ Imports IWshRuntimeLibrary
         Dim nRepCount As Integer = 0
         Dim nFileCount As Integer = 0
         Dim nDirCount As Integer = 0
-        bIsWindowsUpgLicence = My.Computer.FileSystem.FileExists(g_szAppData & "\licence.dat")
+        bIsWindowsUpgLicence = My.Computer.FileSystem.FileExists(g_szAppData & IO.Path.DirectorySeparatorChar & "licence.dat")
 
 
         If Not (files Is Nothing) Then
@@ -258,7 +258,7 @@ Imports IWshRuntimeLibrary
         If (bIsWindowsUpgLicence) Then
             nFileCount -= 1
             'Delete the licence.dat file
-            My.Computer.FileSystem.DeleteFile(g_szAppData & "\licence.dat")
+            My.Computer.FileSystem.DeleteFile(g_szAppData & IO.Path.DirectorySeparatorChar & "licence.dat")
         End If
 
         If (nRepCount > 0) Then
@@ -299,7 +299,7 @@ Imports IWshRuntimeLibrary
                 ' folder.
                 For n = 0 To files.Length - 1
                     If (files(n).Name.EndsWith("gdb", StringComparison.OrdinalIgnoreCase)) Then
-                        My.Computer.FileSystem.DeleteFile(g_szAppData & "\" & files(n).Name)
+                        My.Computer.FileSystem.DeleteFile(g_szAppData & IO.Path.DirectorySeparatorChar & files(n).Name)
                         'Adjust the file count
                         nFileCount -= 1
                     End If
@@ -325,7 +325,7 @@ Imports IWshRuntimeLibrary
                 End If
                 My.Computer.FileSystem.DeleteDirectory(szAppPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
                 ' Drop the last segment, for example "C:\A\B" becomes "C:\A".
-                nChar = szAppPath.LastIndexOf("\")
+                nChar = szAppPath.LastIndexOf(IO.Path.DirectorySeparatorChar)
                 szAppPath = szAppPath.Substring(0, nChar)
                 'Check if this directory exist and/or have files in it
                 If My.Computer.FileSystem.DirectoryExists(szAppPath) Then
@@ -399,7 +399,7 @@ Imports IWshRuntimeLibrary
             Dim wshShortcut As IWshShortcut
 
             'Set and save the shortcut 
-            wshShortcut = wshShell.CreateShortcut(creationDir & "\" & shortcutName & ".lnk")
+            wshShortcut = wshShell.CreateShortcut(creationDir & IO.Path.DirectorySeparatorChar & shortcutName & ".lnk")
             wshShortcut.TargetPath = targetFullpath
             ' In WSH, 1 means the target opens in a normal window.
             wshShortcut.WindowStyle = 1

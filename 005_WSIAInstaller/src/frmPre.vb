@@ -230,8 +230,8 @@ Public Class frmPre
         Dim szPath As String
 
         szPath = My.Application.Info.DirectoryPath
-        If (Not szPath.EndsWith("\")) Then
-            szPath = szPath & "\"
+        If (Not szPath.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+            szPath = szPath & IO.Path.DirectorySeparatorChar
         End If
 
         ReDim str(9)
@@ -277,8 +277,8 @@ Public Class frmPre
 
             strPreviousPath = SZKey.GetValue("InstallPath", "")
             If strPreviousPath <> "" Then
-                If Not (strPreviousPath.EndsWith("\")) Then
-                    strPreviousPath = strPreviousPath & "\"
+                If Not (strPreviousPath.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+                    strPreviousPath = strPreviousPath & IO.Path.DirectorySeparatorChar
                 End If
 
                 strPreviousAppData = strPreviousPath & "Installer.exe"
@@ -296,8 +296,8 @@ Public Class frmPre
             strAppData = SZKey.GetValue("AppData", "")
 
             If strAppData <> "" Then
-                If Not (strAppData.EndsWith("\")) Then
-                    strAppData = strAppData & "\"
+                If Not (strAppData.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+                    strAppData = strAppData & IO.Path.DirectorySeparatorChar
                 End If
             End If
 
@@ -310,11 +310,11 @@ Public Class frmPre
         If bUseHKCU Then
             strPreviousPath = My.Computer.FileSystem.SpecialDirectories.ProgramFiles
 
-            If Not (strPreviousPath.EndsWith("\")) Then
-                strPreviousPath = strPreviousPath & "\"
+            If Not (strPreviousPath.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+                strPreviousPath = strPreviousPath & IO.Path.DirectorySeparatorChar
             End If
 
-            strPreviousPath = strPreviousPath & "Tortetro\Windows Search index analyzer\"
+            strPreviousPath = strPreviousPath & "Tortetro" & IO.Path.DirectorySeparatorChar & "Windows Search index analyzer" & IO.Path.DirectorySeparatorChar
 
 
             strPreviousAppData = strPreviousPath & "Installer.exe"
@@ -475,8 +475,8 @@ Public Class frmPre
 
                     Dim szPath2 As String
                     szPath2 = My.Application.Info.DirectoryPath
-                    If (Not szPath2.EndsWith("\")) Then
-                        szPath2 = szPath2 & "\"
+                    If (Not szPath2.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+                        szPath2 = szPath2 & IO.Path.DirectorySeparatorChar
                     End If
 
                     szNew = szPath2 & "new.tmp"
@@ -545,7 +545,7 @@ Public Class frmPre
                         Me.ManualUninstall(strPreviousPath, strAppData, HKLMRegKey)
                     Else
 
-                        Dim cleanerx64 As String = My.Application.Info.DirectoryPath & "\cleaner.exe"
+                        Dim cleanerx64 As String = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & "cleaner.exe"
 
                         If IO.File.Exists(cleanerx64) Then
                             Dim cleaner64 As Process = New Process
@@ -577,7 +577,7 @@ Public Class frmPre
             Setup = New Process
 
             Try
-                Setup.StartInfo.FileName = My.Application.Info.DirectoryPath & "\setup.exe"
+                Setup.StartInfo.FileName = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & "setup.exe"
                 Setup.Start()
                 Setup.WaitForExit(600000)
             Catch ex As Exception
@@ -586,7 +586,7 @@ Public Class frmPre
 
             If Setup.HasExited Then
 
-                Dim strLaunch As String = My.Application.Info.DirectoryPath & "\launch.tmp"
+                Dim strLaunch As String = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & "launch.tmp"
 
                 If My.Computer.FileSystem.FileExists(strLaunch) Then
 
@@ -636,8 +636,8 @@ Public Class frmPre
                 For i = 0 To di.Length - 1
 
                     fileName = di(i).FullName
-                    If Not (fileName.EndsWith("\")) Then
-                        fileName = fileName & "\"
+                    If Not (fileName.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+                        fileName = fileName & IO.Path.DirectorySeparatorChar
                     End If
 
                     If My.Computer.FileSystem.FileExists(fileName & str(1)) Then
@@ -703,10 +703,10 @@ Public Class frmPre
             Catch ex As Exception
             End Try
 
-            'now remove the Tortetro folder if empty..
+            'now remove the install folder's parent, the Tortetro folder, if empty..
             Dim strGSPath As String = szInstallFolder.Substring(0, szInstallFolder.Length - 1)
 
-            strGSPath = strGSPath.Substring(0, strGSPath.LastIndexOf("\") + 1) + "Tortetro"
+            strGSPath = strGSPath.Substring(0, strGSPath.LastIndexOf(IO.Path.DirectorySeparatorChar))
             If My.Computer.FileSystem.DirectoryExists(strGSPath) Then
                 Dim dirInfo As System.IO.DirectoryInfo
                 dirInfo = My.Computer.FileSystem.GetDirectoryInfo(strGSPath)
@@ -785,8 +785,8 @@ Public Class frmPre
 
         Dim strDesktopPath As String
         strDesktopPath = My.Computer.FileSystem.SpecialDirectories.Desktop
-        If Not (strDesktopPath.EndsWith("\")) Then
-            strDesktopPath = strDesktopPath & "\"
+        If Not (strDesktopPath.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+            strDesktopPath = strDesktopPath & IO.Path.DirectorySeparatorChar
         End If
         strDesktopPath = strDesktopPath & "WSia.lnk"
         If My.Computer.FileSystem.FileExists(strDesktopPath) Then
@@ -797,8 +797,8 @@ Public Class frmPre
         End If
 
         strDesktopPath = My.Computer.FileSystem.SpecialDirectories.Programs
-        If Not (strDesktopPath.EndsWith("\")) Then
-            strDesktopPath = strDesktopPath & "\"
+        If Not (strDesktopPath.EndsWith(IO.Path.DirectorySeparatorChar)) Then
+            strDesktopPath = strDesktopPath & IO.Path.DirectorySeparatorChar
         End If
         strDesktopPath = strDesktopPath & "WSia"
 
