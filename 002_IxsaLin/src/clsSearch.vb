@@ -222,6 +222,7 @@ Public Class clsSearch
             progFind.prog.Maximum = CInt(l1 \ &H10000)
             progFind.prog.Refresh()
             progFind.prog.BringToFront()
+            progFind.Show()
         End If
         If bytFind.Length = 1 Then bSingleByte = True
         If ibFirstSeg = 0 Then
@@ -254,6 +255,7 @@ Public Class clsSearch
                         End If
                     Next
                     If bFound Then
+                        If bProg Then progFind.Close()
                         Return lFind
                     End If
                 End If
@@ -264,12 +266,15 @@ Public Class clsSearch
             If bProg Then
                 progFind.prog.Value += 1
                 progFind.BringToFront()
+                ' Lets the window handle a click on Cancel.
+                Application.DoEvents()
             End If
         Next
+        If bProg Then progFind.Close()
         Return -1
     End Function
     ''' <summary>
-    ''' Reads begin at the stream's current Position; each ReadByte advances it.
+    ''' Reads begin at lngOffset; each ReadByte advances the stream's Position.
     ''' </summary>
     Public Function Find(file As IO.FileStream, bytFind() As Byte, lngOffset As Long, bProg As Boolean) As Long
         Dim l1 As Long = file.Length - 1
@@ -297,17 +302,19 @@ Public Class clsSearch
             progFind.prog.Maximum = CInt(l1 >> 16)
             progFind.prog.Refresh()
             progFind.prog.BringToFront()
+            progFind.Show()
         End If
         If bytFind.Length = 1 Then bSingleByte = True
         If ibFirstSeg = 0 Then
             i = CInt(l1 >> 16)
         Else
-            i = CInt(l1 >> 17)
+            i = CInt((l1 >> 16) + 1)
         End If
         '16 bit segments
         For lngN = CInt(ibFirstSegRemainder) To i
             If lngN = ibFirstSegRemainder Then
-                ibFromSeg = ibFirstSegRemainder + lngOffset Mod 65536
+                ibFromSeg = (lngN << 16) + lngOffset Mod 65536
+                file.Position = ibFromSeg
                 ibToSeg = l1
             ElseIf lngN = i Then
                 ibFromSeg = lngN << 16
@@ -328,6 +335,7 @@ Public Class clsSearch
                         End If
                     Next
                     If bFound Then
+                        If bProg Then progFind.Close()
                         Return lFind
                     End If
                     ' Rewinds to the byte after the candidate so overlapping matches are not
@@ -340,8 +348,11 @@ Public Class clsSearch
             If bProg Then
                 progFind.prog.Value += 1
                 progFind.BringToFront()
+                ' Lets the window handle a click on Cancel.
+                Application.DoEvents()
             End If
         Next
+        If bProg Then progFind.Close()
         Return -1
     End Function
     ''' <summary>

@@ -835,7 +835,8 @@ Public Class frmSearchView
             ' of 1000 bytes gives (500 / 1000) * 1000 = 500.
             iCalcPercent = CInt(Int((m_iPos + 1) / len * 1000))
             If iCalcPercent > lastpercent Then
-                prog.Value = iCalcPercent
+                ' The bar belongs to the UI thread, so the update is marshalled through Invoke.
+                prog.Invoke(New ZArgDel(Sub() prog.Value = iCalcPercent))
                 lastpercent = iCalcPercent
             End If
 
@@ -967,7 +968,7 @@ Public Class frmSearchView
             End If
         Loop
 
-        prog.Invalidate()
+        prog.Invoke(New ZArgDel(AddressOf prog.Invalidate))
 
 
     End Sub
