@@ -17,34 +17,6 @@
 #define IDNO 7
 #define IDCLOSE 8
 
-/* Writes a UTF-16 string, as Windows passes it, to standard error in UTF-8. */
-static void put_utf16(const uint16_t *s)
-{
-    for (; s && *s; s++) {
-        uint32_t c = *s;
-        if (c >= 0xD800 && c < 0xDC00 && s[1] >= 0xDC00 && s[1] < 0xE000) {
-            c = 0x10000 + ((c - 0xD800) << 10) + (s[1] - 0xDC00);
-            s++;
-        }
-        if (c < 0x80) {
-            fputc((int)c, stderr);
-        } else if (c < 0x800) {
-            fputc(0xC0 | (c >> 6), stderr);
-            fputc(0x80 | (c & 0x3F), stderr);
-        } else if (c < 0x10000) {
-            fputc(0xE0 | (c >> 12), stderr);
-            fputc(0x80 | ((c >> 6) & 0x3F), stderr);
-            fputc(0x80 | (c & 0x3F), stderr);
-        } else {
-            fputc(0xF0 | (c >> 18), stderr);
-            fputc(0x80 | ((c >> 12) & 0x3F), stderr);
-            fputc(0x80 | ((c >> 6) & 0x3F), stderr);
-            fputc(0x80 | (c & 0x3F), stderr);
-        }
-    }
-    fputc('\n', stderr);
-}
-
 static int first_offered(int buttons)
 {
     static const int flags[] = {TDCBF_OK_BUTTON, TDCBF_YES_BUTTON, TDCBF_NO_BUTTON,
@@ -55,17 +27,18 @@ static int first_offered(int buttons)
     return IDOK;
 }
 
-int TaskDialog(void *hWndParent, int32_t hInstance, const uint16_t *pszWindowTitle,
-               const uint16_t *pszMainInstruction, const uint16_t *pszContent,
+/* The project declares it with Declare Unicode, whose ByVal strings Mono hands over as
+ * null-terminated UTF-8 strings. */
+int TaskDialog(void *hWndParent, int32_t hInstance, const char *pszWindowTitle,
+               const char *pszMainInstruction, const char *pszContent,
                int32_t dwCommonButtons, uint32_t pszIcon, int32_t *pnButton)
 {
     char line[256];
     int pressed;
 
     (void)hWndParent; (void)hInstance; (void)pszIcon;
-    put_utf16(pszWindowTitle);
-    put_utf16(pszMainInstruction);
-    put_utf16(pszContent);
+    fprintf(stderr, "%s\n%s\n%s\n", pszWindowTitle ? pszWindowTitle : "",
+            pszMainInstruction ? pszMainInstruction : "", pszContent ? pszContent : "");
     fflush(stderr);
     pressed = first_offered(dwCommonButtons);
     if (fgets(line, sizeof line, stdin)) {
