@@ -10,4 +10,4 @@ HOME=$(mktemp -d)
 export HOME MONO_REGISTRY_PATH="$HOME/registry"
 export LD_LIBRARY_PATH="$PWD/stubs/native${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 mkdir -p "$HOME/Desktop"
-xvfb-run -a mono "$runner" --noresult 00*/tests/bin/Debug/*.Tests.dll
+xvfb-run -a mono "$runner" --noresult --agents=1 00*/tests/bin/Debug/*.Tests.dll
