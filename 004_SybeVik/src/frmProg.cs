@@ -26,7 +26,7 @@ namespace SybeVik
             btnCancel.Location = new Point(135, 56);
             btnCancel.Size = new Size(115, 28);
             btnCancel.Text = "Cancel";
-            btnCancel.UseVisualStyleBackColor = true;
+            btnCancel.BackColor = SystemColors.Control;
             btnCancel.Click += btnCancel_Click;
             BackColor = Color.Black;
             ClientSize = new Size(380, 96);
