@@ -38,6 +38,7 @@ Partial Class frmProg
         '
         'btnCancel
         '
+        Me.btnCancel.BackColor = System.Drawing.SystemColors.Control
         Me.btnCancel.Location = New System.Drawing.Point(135, 40)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(115, 28)

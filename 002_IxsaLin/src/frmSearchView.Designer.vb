@@ -481,6 +481,7 @@ Partial Class frmSearchView
         'btnClose
         '
         Me.btnClose.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnClose.BackColor = System.Drawing.SystemColors.Control
         Me.btnClose.Location = New System.Drawing.Point(450, 353)
         Me.btnClose.Name = "btnClose"
         Me.btnClose.Size = New System.Drawing.Size(88, 24)
@@ -491,6 +492,7 @@ Partial Class frmSearchView
         'btnGoTo
         '
         Me.btnGoTo.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.btnGoTo.BackColor = System.Drawing.SystemColors.Control
         Me.btnGoTo.Enabled = False
         Me.btnGoTo.Location = New System.Drawing.Point(350, 353)
         Me.btnGoTo.Name = "btnGoTo"
