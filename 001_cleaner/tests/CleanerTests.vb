@@ -14,7 +14,7 @@ Imports Microsoft.Win32
         Dim vendor As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), "Tortetro")
         Dim install As String = Path.Combine(vendor, "Windows Search index analyzer")
         Directory.CreateDirectory(install)
-        File.WriteAllText(Path.Combine(install, "wsia.exe"), "program")
+        File.WriteAllText(Path.Combine(install, "WSIA.exe"), "program")
         For Each key As String In {UninstallKey & "\Sub", ProductsKey, FeaturesKey, UpgradeKey}
             Registry.LocalMachine.CreateSubKey(key).Close()
         Next

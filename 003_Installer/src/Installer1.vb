@@ -77,7 +77,7 @@ Imports IWshRuntimeLibrary
                 Try
                     Dim bF As Boolean
                     bF = CreateShortCut("WSia", My.Computer.FileSystem.SpecialDirectories.Desktop _
-                    , sLoc & "WSia.exe", Path.GetDirectoryName(sLoc))
+                    , sLoc & "WSIA.exe", Path.GetDirectoryName(sLoc))
                 Catch
                 End Try
             End If
@@ -102,7 +102,7 @@ Imports IWshRuntimeLibrary
             Try
                 Dim bF As Boolean
                 bF = CreateShortCut("Windows Search Index Analyzer", szStartMenuPrograms _
-                , sLoc & "WSia.exe", Path.GetDirectoryName(sLoc))
+                , sLoc & "WSIA.exe", Path.GetDirectoryName(sLoc))
             Catch
             End Try
         End If

@@ -50,8 +50,8 @@ Imports Microsoft.Win32
         File.WriteAllText(Path.Combine(startMenu, "Windows Search Index Analyzer.lnk"), "old")
         Install("/dts=1", "/blob=1")
         Dim target As String = m_Root & "targ" & Path.DirectorySeparatorChar
-        Assert.That(File.ReadAllText(Path.Combine(My.Computer.FileSystem.SpecialDirectories.Desktop, "WSia.lnk")), Does.Contain("TargetPath=" & target & "WSia.exe"))
-        Assert.That(File.ReadAllText(Path.Combine(startMenu, "Windows Search Index Analyzer.lnk")), Does.Contain("TargetPath=" & target & "WSia.exe"))
+        Assert.That(File.ReadAllText(Path.Combine(My.Computer.FileSystem.SpecialDirectories.Desktop, "WSia.lnk")), Does.Contain("TargetPath=" & target & "WSIA.exe"))
+        Assert.That(File.ReadAllText(Path.Combine(startMenu, "Windows Search Index Analyzer.lnk")), Does.Contain("TargetPath=" & target & "WSIA.exe"))
         Assert.That(ProductValue("InstallPath"), [Is].EqualTo(target))
         Assert.That(ProductValue("NewInstall"), [Is].EqualTo("True"))
         Assert.That(File.ReadAllText(m_Root & "sourc" & Path.DirectorySeparatorChar & "launch.tmp").Trim(), [Is].EqualTo(target))

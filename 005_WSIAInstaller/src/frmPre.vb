@@ -155,7 +155,7 @@ Public Class frmPre
         BUTTON_ERROR = 6
     End Enum
 
-    Private Declare Function MoveFileEx Lib "kernel32" Alias "MoveFileExA" (ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal dwFlags As Integer) As Integer
+    Private Declare Function MoveFileEx Lib "kernel32" Alias "MoveFileExA" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpExistingFileName As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpNewFileName As String, ByVal dwFlags As Integer) As Integer
 
     Declare Auto Sub GetNativeSystemInfo _
     Lib "kernel32.dll" (ByRef lpSystemInfo As SYSTEM_INFO)
@@ -348,7 +348,7 @@ Public Class frmPre
 
             If strPreviousPath <> "" Then
 
-                strPreviousExe = strPreviousPath & "wsia.exe"
+                strPreviousExe = strPreviousPath & "WSIA.exe"
 
                 If My.Computer.FileSystem.FileExists(strPreviousExe) And Not fvi Is Nothing Then
                     Dim fvi2 As System.Diagnostics.FileVersionInfo

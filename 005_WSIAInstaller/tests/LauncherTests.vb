@@ -9,6 +9,7 @@ Imports Microsoft.Win32
     Private Const UninstallKey As String = "Software\Microsoft\Windows\CurrentVersion\Uninstall\{B489E3A6-B50A-445A-9D13-66A8D262E7BA}"
     Private Shared ReadOnly Sep As String = Path.DirectorySeparatorChar
     Private Shared ReadOnly DefaultInstall As String = Path.Combine(My.Computer.FileSystem.SpecialDirectories.ProgramFiles, "Tortetro", "Windows Search index analyzer") & Sep
+    Private Shared ReadOnly ProgramData As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Tortetro")
     Private Shared ReadOnly Leftovers As String() = {"setup.exe", "WSIA Setup.msi", "cleaner.exe", "setup.exe.manifest", "WSIA Installer.exe.manifest", "new2.tmp", "new3.tmp"}
     Private m_Root As String
     Private m_Output As String
@@ -20,6 +21,8 @@ Imports Microsoft.Win32
         Registry.LocalMachine.DeleteSubKeyTree(UninstallKey, False)
         ' Setup installs under Program Files, which Mono puts at /opt: the vendor folder goes too.
         If Directory.Exists(DefaultInstall) Then Directory.Delete(Path.GetDirectoryName(Path.GetDirectoryName(DefaultInstall)), True)
+        ' So does the data folder that the started program makes.
+        If Directory.Exists(ProgramData) Then Directory.Delete(ProgramData, True)
     End Sub
 
     ''' <summary>
@@ -60,14 +63,14 @@ Imports Microsoft.Win32
     End Sub
 
     ''' <summary>
-    ''' An earlier install registered under the product code, with wsia.exe copied from
+    ''' An earlier install registered under the product code, with WSIA.exe copied from
     ''' programFile, its Installer.exe, and the HKCU values the program keeps.
     ''' </summary>
     Private Function MakeInstall(programFile As String, build As Integer) As String
         Dim install As String = m_Root & "Program Files" & Sep & "Tortetro" & Sep & "Windows Search index analyzer" & Sep
         Dim built As String = TestContext.CurrentContext.TestDirectory & Sep
         Directory.CreateDirectory(install)
-        File.Copy(built & programFile, install & "wsia.exe")
+        File.Copy(built & programFile, install & "WSIA.exe")
         File.Copy(built & "Installer.exe", install & "Installer.exe")
         File.Copy(built & "IWshRuntimeLibrary.dll", install & "IWshRuntimeLibrary.dll")
         File.WriteAllText(install & "IxsaLin.dll", "old")
@@ -102,14 +105,18 @@ Imports Microsoft.Win32
         Assert.That(File.Exists(layout & "launch.tmp"), [Is].False)
         Assert.That(Leftovers.Where(Function(name) File.Exists(layout & name)), [Is].Empty)
         Assert.That(Directory.Exists(sibling), [Is].False)
+        For Each name As String In {layout & "new.tmp", layout & "WSIA Installer.exe", layout}
+            Assert.That(m_Prompts, Does.Contain("MoveFileEx: " & name & " is to be removed at restart"))
+        Next
+        Assert.That(m_Prompts, Does.Not.Contain("Exception"))
     End Sub
 
     <Test> Public Sub OlderVersionIsRemovedOnlyWhenTheUserSaysYes()
-        ' cleaner.exe carries no version, so as wsia.exe it is older than new.tmp's 2.1.
+        ' cleaner.exe carries no version, so as WSIA.exe it is older than new.tmp's 2.1.
         Dim install As String = MakeInstall("cleaner.exe", 0)
         RunLauncher(MakeLayout(), "n" & vbLf)
         Assert.That(m_Prompts, Does.Contain("needs to be removed"))
-        Assert.That(File.Exists(install & "wsia.exe"), [Is].True)
+        Assert.That(File.Exists(install & "WSIA.exe"), [Is].True)
         Assert.That(InstallPath(), [Is].EqualTo(install))
         Assert.That(Directory.Exists(DefaultInstall), [Is].False)
 
@@ -133,11 +140,12 @@ Imports Microsoft.Win32
     End Sub
 
     <Test> Public Sub UpToDateInstallIsOnlyReported()
-        Dim install As String = MakeInstall("WSIA.exe", 5)
+        RunLauncher(MakeLayout(), "")
+        Dim installed = Directory.GetFiles(DefaultInstall).ToDictionary(Function(name) name, Function(name) File.GetLastWriteTimeUtc(name))
+        Directory.Delete(m_Root & "launcher", True)
         RunLauncher(MakeLayout(), vbLf)
         Assert.That(m_Prompts, Does.Contain("may already be installed"))
-        Assert.That(File.ReadAllText(install & "IxsaLin.dll"), [Is].EqualTo("old"))
-        Assert.That(InstallPath(), [Is].EqualTo(install))
-        Assert.That(Directory.Exists(DefaultInstall), [Is].False)
+        Assert.That(Directory.GetFiles(DefaultInstall).ToDictionary(Function(name) name, Function(name) File.GetLastWriteTimeUtc(name)), [Is].EqualTo(installed))
+        Assert.That(InstallPath(), [Is].EqualTo(DefaultInstall))
     End Sub
 End Class
