@@ -141,11 +141,12 @@ Imports Microsoft.Win32
 
     <Test> Public Sub UpToDateInstallIsOnlyReported()
         RunLauncher(MakeLayout(), "")
-        Dim installed = Directory.GetFiles(DefaultInstall).ToDictionary(Function(name) name, Function(name) File.GetLastWriteTimeUtc(name))
+        Dim snapshot = Function() Directory.GetFiles(DefaultInstall).ToDictionary(Function(name) name, Function(name) File.GetLastWriteTimeUtc(name))
+        Dim installed = snapshot()
         Directory.Delete(m_Root & "launcher", True)
         RunLauncher(MakeLayout(), vbLf)
         Assert.That(m_Prompts, Does.Contain("may already be installed"))
-        Assert.That(Directory.GetFiles(DefaultInstall).ToDictionary(Function(name) name, Function(name) File.GetLastWriteTimeUtc(name)), [Is].EqualTo(installed))
+        Assert.That(snapshot(), [Is].EqualTo(installed))
         Assert.That(InstallPath(), [Is].EqualTo(DefaultInstall))
     End Sub
 End Class
