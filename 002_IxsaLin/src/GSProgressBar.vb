@@ -46,6 +46,7 @@ Public Class GSProgressBar
    Protected Overrides Sub OnResize(ByVal e As System.EventArgs)
       'Force Redraw On Resize
       Me.Invalidate()
+      MyBase.OnResize(e)
    End Sub
    ''' <summary>
    ''' Clears to the back colour and fills a white track inset 3 pixels. It then fills a vertical
@@ -93,7 +94,6 @@ Public Class GSProgressBar
       ' The border must come after both fills, or they would paint over its inner white line.
       Draw3DBorder(g)
       brush.Dispose()
-      g.Dispose()
    End Sub
 
 #End Region
@@ -204,6 +204,8 @@ Public Class GSProgressBar
             rFC.Height = Me.ClientRectangle.Height - 6
             rFC.Width = Me.ClientRectangle.Width - 6
 
+            ' Equal bounds would divide by zero below, and OnPaint draws nothing for them.
+            If max = min Then Exit Property
             Dim percent As Decimal = CDec((val - min) / (max - min))
             myRC.Width = CInt(myRC.Width * percent)
 
@@ -216,10 +218,10 @@ Public Class GSProgressBar
             ' The strip runs from the smaller width to the larger one, whether the bar grew or
             ' shrank, and spans the full control height.
             If myRC.Width > rFC.Width Then
-                rRC.X = rFC.Size.Width
+                rRC.X = rFC.X + rFC.Width
                 rRC.Width = myRC.Width - rFC.Width
             Else
-                rRC.X = myRC.Size.Width
+                rRC.X = myRC.X + myRC.Width
                 rRC.Width = rFC.Width - myRC.Width
             End If
             rRC.Height = Me.Height
@@ -311,6 +313,7 @@ Public Class GSProgressBar
         g.DrawLine(BackColorPen, Me.ClientRectangle.Width - 1, 0, Me.ClientRectangle.Width - 1, 1)
         g.DrawLine(BackColorPen, Me.ClientRectangle.Width - 1, Me.ClientRectangle.Height - 2, Me.ClientRectangle.Width - 1, Me.ClientRectangle.Height - 1)
         g.DrawLine(BackColorPen, Me.ClientRectangle.Width - 2, Me.ClientRectangle.Height - 1, Me.ClientRectangle.Width - 1, Me.ClientRectangle.Height - 1)
+        BackColorPen.Dispose()
     End Sub
 
     Private Sub GSProgressBar_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

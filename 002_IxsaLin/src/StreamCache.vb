@@ -9,7 +9,8 @@ Public Class StreamCache
             Return m_propCacheSize
         End Get
         Set(ByVal Value As Integer)
-            ' Sizes above 8 MB are ignored. An accepted size reloads the buffer from offset 0.
+            ' Sizes above 8 MB are ignored. An accepted size reloads the buffer from offset 0, and
+            ' reading starts again there.
             If Value > 8388608 Then Exit Property
             m_propCacheSize = Value
             StartCache()
@@ -22,14 +23,14 @@ Public Class StreamCache
     End Property
     Public Property Position() As Long
         Get
-            Return m_CacheStream.position
+            Return m_Pos + m_CachePointer
         End Get
         Set(ByVal Value As Long)
             ' The buffer is reloaded only when the target lies outside the current block. m_Pos is
             ' set one block low because UpdateCache adds one block. Example: size 8, value 20
             ' gives stream position 16, m_Pos 8 then 16, pointer 4.
-            If Value < m_Pos Or Value > m_Pos + m_propCacheSize Then
-                m_Pos = CInt((Value \ m_propCacheSize) * m_propCacheSize - m_propCacheSize)
+            If Value < m_Pos Or Value >= m_Pos + m_propCacheSize Then
+                m_Pos = (Value \ m_propCacheSize) * m_propCacheSize - m_propCacheSize
                 m_CacheStream.position = (Value \ m_propCacheSize) * m_propCacheSize
                 UpdateCache()
 
@@ -56,7 +57,7 @@ Public Class StreamCache
     ''' <summary>
     ''' Stream offset of m_Cache(0).
     ''' </summary>
-    Private m_Pos As Integer
+    Private m_Pos As Long
 
     Public Sub New(ByVal cache As IStreamCacheStream)
         m_CacheStream = cache
@@ -67,6 +68,7 @@ Public Class StreamCache
         m_CacheStream.Reset()
         m_Cache = m_CacheStream.ReadBytes(m_propCacheSize)
         m_Pos = 0
+        m_CachePointer = 0
     End Sub
 
     Private Sub UpdateCache()

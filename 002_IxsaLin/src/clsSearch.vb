@@ -33,6 +33,7 @@ Public Class clsSearch
     Public Sub SetBinaryData(bData() As Byte)
         If bData Is Nothing Then Exit Sub
         If bData.Length = 0 Then Exit Sub
+        vint.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
         vint.SearchData = bData
         m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
     End Sub
@@ -64,7 +65,7 @@ Public Class clsSearch
         Dim bD() As Byte
         If My.Computer.FileSystem.FileExists(szFile) = False Then Exit Sub
         Try
-            fil = New IO.FileStream(szFile, IO.FileMode.Open)
+            fil = New IO.FileStream(szFile, IO.FileMode.Open, IO.FileAccess.Read)
             If fil.Length < 16777216 Then
                 ReDim bD(0 To CInt(fil.Length - 1))
                 fil.Read(bD, 0, CInt(fil.Length))
@@ -214,6 +215,8 @@ Public Class clsSearch
         Dim bSm() As Byte
         Dim progFind As New frmProg
 
+        ' An empty pattern has no first byte to look for, so it is never found.
+        If bytFind.Length = 0 Then Return -1
         If bProg Then
             progFind = New frmProg
             progFind.prog.Minimum = 0
@@ -295,6 +298,7 @@ Public Class clsSearch
         Dim bSm() As Byte
         Dim progFind As frmProg = Nothing
 
+        If bytFind.Length = 0 Then Return -1
         If bProg Then
             progFind = New frmProg
             progFind.prog.Minimum = 0

@@ -484,6 +484,9 @@ Public Class frmSearchView
                 ' during the run.
                 worker.RunWorkerAsync()
 
+            Else
+                ' With no worker to finish, the search ends here as a finished one does.
+                worker_RunWorkerCompleted(Me, New System.ComponentModel.RunWorkerCompletedEventArgs(Nothing, Nothing, False))
             End If
         Else
             ' Stopping only raises the flag. The worker sees it at its next 50000-byte check, and
@@ -740,9 +743,9 @@ Public Class frmSearchView
                 If CheckBox6.Checked = True Then
                     lcounter = lcounter * 2
                 End If
-                ' BitConverter yields the four little-endian bytes of the Int32 parsed by Val from
-                ' the text.
-                m_SearchItems(lcounter).TheBytes = BitConverter.GetBytes(CInt(Val(modGen.StripSpaces(szTmp))))
+                ' BitConverter yields the four little-endian bytes of the Int32 that Val reads from
+                ' the text as hex digits, the digits and A-F that the value box accepts.
+                m_SearchItems(lcounter).TheBytes = BitConverter.GetBytes(CInt(Val("&H" & modGen.StripSpaces(szTmp))))
                 ' trim excess trailing zero bytes we receive from this conversion
                 For i = m_SearchItems(lcounter).TheBytes.Length - 1 To 0 Step -1
                     If m_SearchItems(lcounter).TheBytes.Length > 1 Then
@@ -760,7 +763,8 @@ Public Class frmSearchView
                     For li = 0 To (m_SearchItems(lcounter).szBytes.Length + 1) \ 3 - 1
                         szTmp = szTmp & m_SearchItems(lcounter).szBytes.Substring(((m_SearchItems(lcounter).szBytes.Length + 1) \ 3 - 1 - li) * 3, 2) & " "
                     Next
-                    szTmp = szTmp.Substring(0, szTmp.Length - 1)
+                    ' A one-digit value gives no pair and so no trailing space to cut.
+                    szTmp = szTmp.TrimEnd(" "c)
                     m_SearchItems(lcounter + 1).szBytes = szTmp
                     ' The reversed value is a separate copy in the next slot, the same layout as
                     ' the reversed hex items.
@@ -989,6 +993,8 @@ Public Class frmSearchView
 
     Private Sub worker_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles worker.RunWorkerCompleted
         t.Stop()
+        ' A search that failed says so, rather than ending as if it had finished.
+        If e.Error IsNot Nothing Then MsgBox(e.Error.Message, MsgBoxStyle.Exclamation, Me.Text)
         ' Clearing m_Searching before the toggles lets them rebuild the enabled state from the
         ' lists and results.
         m_Searching = False
@@ -1090,6 +1096,9 @@ Public Class frmSearchView
                 worker = New System.ComponentModel.BackgroundWorker
                 worker.RunWorkerAsync()
 
+            Else
+                ' With no worker to finish, the search ends here as a finished one does.
+                worker_RunWorkerCompleted(Me, New System.ComponentModel.RunWorkerCompletedEventArgs(Nothing, Nothing, False))
             End If
 
         Else
@@ -1132,6 +1141,9 @@ Public Class frmSearchView
                 worker = New System.ComponentModel.BackgroundWorker
                 worker.RunWorkerAsync()
 
+            Else
+                ' With no worker to finish, the search ends here as a finished one does.
+                worker_RunWorkerCompleted(Me, New System.ComponentModel.RunWorkerCompletedEventArgs(Nothing, Nothing, False))
             End If
         Else
             m_Cancel = True
@@ -1151,7 +1163,7 @@ Public Class frmSearchView
 
         If Not Asc(e.KeyChar) = 8 Then
 
-            ' Digits and upper-case A-F pass here, but the value is later parsed with Val.
+            ' Digits and upper-case A-F pass here; the value is read as hex.
             If Asc(e.KeyChar) < 48 Then
                 e.KeyChar = ""
             ElseIf Asc(e.KeyChar) > 57 Then
@@ -1203,6 +1215,5 @@ Public Class frmSearchView
     End Sub
 
     Private Sub frmSearchView_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.LostFocus
-        Stop
     End Sub
 End Class

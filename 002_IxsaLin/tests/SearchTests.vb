@@ -75,6 +75,8 @@ Imports IxsaLin
             Assert.That(search.Find(file, "index", 0, False, True), [Is].EqualTo(80000))
             Assert.That(search.Find(data, "index", 0, False, True), [Is].EqualTo(80000))
             Assert.That(search.Find(data, "index", 0, False, False), [Is].EqualTo(70000))
+            Assert.That(search.Find(data, "", 0, False, False), [Is].EqualTo(-1))
+            Assert.That(search.Find(file, "", 0, False, False), [Is].EqualTo(-1))
         End Using
     End Sub
 
@@ -101,6 +103,9 @@ Imports IxsaLin
 
     <Test> Public Sub DialogFindsTheHexItemsOffsetsInGivenData()
         Dim search As New clsSearch(DriveSerial())
+        ' A file of 16 MiB is handed to the view as a stream; the bytes set after it replace it.
+        Dim large As FileStream = MakeFile(New Byte(16777215) {})
+        search.SetFileData(large)
         search.SetBinaryData(MakeData())
         Dim driver As New Timer With {.Interval = 50}
         Dim started As Boolean = False
@@ -130,5 +135,84 @@ Imports IxsaLin
         Assert.That(search.Results, [Is].EqualTo({10, 196606}))
         Assert.That(search.Result, [Is].EqualTo(196606))
         search.Close()
+    End Sub
+
+    <Test> Public Sub DialogReadsValuesAsHexAndStartsAgainAfterALimitOfNone()
+        Dim search As New clsSearch(DriveSerial())
+        Dim data(99999) As Byte
+        data(100) = &H1A
+        data(200) = 5
+        search.SetBinaryData(data)
+        Dim driver As New Timer With {.Interval = 50}
+        Dim started As Boolean = False
+        Dim afterNone As String = Nothing
+        Dim found As String() = Nothing
+        AddHandler driver.Tick, Sub()
+                                    Dim view As Form = Application.OpenForms.OfType(Of frmSearchView)().SingleOrDefault()
+                                    If view Is Nothing Then Return
+                                    Dim ctl = Function(name As String) view.Controls.Find(name, True).Single()
+                                    Dim btnSearch = CType(ctl("btnSearchValue"), Button)
+                                    If Not started Then
+                                        started = True
+                                        CType(ctl("tabSearch"), TabControl).SelectedTab = CType(ctl("tabValue"), TabPage)
+                                        ' A one-digit value with Check Reverse Order on, and one with a hex letter.
+                                        For Each item As String In {"1A", "5"}
+                                            ctl("txtValue").Text = item
+                                            GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl("txtValue"), {New KeyEventArgs(Keys.D5)})
+                                            CType(ctl("btnAddValue"), Button).PerformClick()
+                                        Next
+                                        CType(ctl("CheckBox6"), CheckBox).Checked = True
+                                        ctl("TextBox4").Text = "0"
+                                        btnSearch.PerformClick()
+                                        afterNone = btnSearch.Text
+                                        If afterNone <> "Start Search" Then view.Close() : Return
+                                        ctl("TextBox4").Text = "50"
+                                        btnSearch.PerformClick()
+                                    ElseIf btnSearch.Text = "Start Search" Then
+                                        driver.Stop()
+                                        found = CType(ctl("lvwResults"), ListView).Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).ToArray()
+                                        view.Close()
+                                    End If
+                                End Sub
+        driver.Start()
+        search.ShowDialog(Nothing, FormStartPosition.CenterScreen)
+        Assert.That(afterNone, [Is].EqualTo("Start Search"), "a search allowed no results stayed started")
+        Assert.That(found, [Is].EqualTo({"0x64", "0xC8"}))
+    End Sub
+
+    <Test> Public Sub StreamCacheReadsTheByteAtThePositionItIsGivenAndReports()
+        Dim name As String = Path.GetTempFileName()
+        Try
+            Using file As New FileStream(name, FileMode.Open)
+                For i As Integer = 0 To 99
+                    file.WriteByte(CByte(i))
+                Next
+                ' Past 2 GiB; the file stays sparse.
+                file.Position = 2600000000L
+                file.WriteByte(7)
+                Dim cache As New StreamCache(New StreamCacheFileStream(file))
+                cache.CacheSize = 8
+                cache.ReadByte()
+                cache.ReadByte()
+                cache.ReadByte()
+                Assert.That(cache.Position, [Is].EqualTo(3))
+                ' A new size reloads from offset 0, and reading starts there.
+                cache.CacheSize = 16
+                Assert.That(cache.ReadByte(), [Is].EqualTo(0))
+                ' The start of the block after the loaded one.
+                cache.Position = 16
+                Assert.That(cache.ReadByte(), [Is].EqualTo(16))
+                cache.Position = 2600000000L
+                Assert.That(cache.ReadByte(), [Is].EqualTo(7))
+            End Using
+        Finally
+            File.Delete(name)
+        End Try
+    End Sub
+
+    <Test> Public Sub BarTakesAValueWhenMinimumEqualsMaximum()
+        Dim bar As New GSProgressBar With {.Maximum = 5}
+        bar.Minimum = 5
+        Assert.DoesNotThrow(Sub() bar.Value = 5)
     End Sub
 End Class
