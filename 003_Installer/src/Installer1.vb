@@ -135,7 +135,7 @@ Imports IWshRuntimeLibrary
         End If
 
         If bFLARAI Then
-            Dim fs As FileStream = New FileStream(szLaunchTmpFile, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+            Dim fs As FileStream = New FileStream(szLaunchTmpFile, FileMode.Create, FileAccess.ReadWrite)
             Dim fsout As New StreamWriter(fs)
             fsout.WriteLine(sLoc)
             fsout.Close()
@@ -183,8 +183,8 @@ Imports IWshRuntimeLibrary
             If Not (regKey Is Nothing) Then
                 ' A missing value reads as an empty string.
                 g_szAppData = CStr(regKey.GetValue("AppData", ""))
+                regKey.Close()
             End If
-            regKey.Close()
             ' Strip the trailing backslash so later appends give one separator, for example
             ' "C:\Data\" becomes "C:\Data".
             If g_szAppData.EndsWith(IO.Path.DirectorySeparatorChar) Then
@@ -211,6 +211,8 @@ Imports IWshRuntimeLibrary
             If (regKey.SubKeyCount = 0) Then
                 regKey.Close()
                 CurUsr.DeleteSubKey("Software\Tortetro")
+            Else
+                regKey.Close()
             End If
         Catch
         End Try
@@ -222,6 +224,9 @@ Imports IWshRuntimeLibrary
 
         Dim bIsWindowsUpgLicence As Boolean
 
+        ' Without a data folder (no AppData value, or the program never made it) there is nothing
+        ' left to clean up.
+        If Not My.Computer.FileSystem.DirectoryExists(g_szAppData) Then Exit Sub
         Dim AppDir As DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(g_szAppData)
         Dim files() As FileInfo = AppDir.GetFiles()
         Dim adirs() As DirectoryInfo = AppDir.GetDirectories()
@@ -319,7 +324,7 @@ Imports IWshRuntimeLibrary
             'Loop to ensure that the directories that don't have any files in them will be removed
             Do
                 ' Walk upward, deleting each folder, until the vendor folder or a parent that
-                ' holds files is reached.
+                ' holds files or other folders is reached.
                 If szAppPath.EndsWith("Tortetro") Then
                     Exit Do
                 End If
@@ -332,7 +337,7 @@ Imports IWshRuntimeLibrary
                     Dim Dir As DirectoryInfo = My.Computer.FileSystem.GetDirectoryInfo(szAppPath)
                     Dim files1() As FileInfo = Dir.GetFiles()
                     If Not (files1 Is Nothing) Then
-                        If (files1.Length > 0) Then
+                        If (files1.Length > 0 Or Dir.GetDirectories().Length > 0) Then
                             Exit Do
                         End If
                     End If

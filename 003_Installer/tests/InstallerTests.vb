@@ -104,4 +104,22 @@ Imports Microsoft.Win32
         Assert.That(Directory.GetFiles(data).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f), [Is].EqualTo({"a.gdb", "b.gdb"}))
         Assert.That(Registry.CurrentUser.OpenSubKey(ProductKey), [Is].Null)
     End Sub
+
+    <Test> Public Sub UninstallKeepsAFolderBesideTheDataFolder()
+        Dim data As String = MakeDataFolder()
+        Dim other As String = m_Root & "Tortetro" & Path.DirectorySeparatorChar & "WSIA" & Path.DirectorySeparatorChar & "Other"
+        Directory.CreateDirectory(other)
+        File.WriteAllText(Path.Combine(other, "keep.txt"), "keep")
+        RunHost("y" & vbLf, "/u")
+        Assert.That(Directory.Exists(data), [Is].False)
+        Assert.That(File.Exists(Path.Combine(other, "keep.txt")), [Is].True)
+    End Sub
+
+    <Test> Public Sub UninstallWithoutADataFolderStillSucceeds()
+        Registry.CurrentUser.CreateSubKey(ProductKey).Close()
+        File.WriteAllText(Path.Combine(My.Computer.FileSystem.SpecialDirectories.Desktop, "WSia.lnk"), "shortcut")
+        Assert.That(RunHost("", "/u"), [Is].Empty)
+        Assert.That(File.Exists(Path.Combine(My.Computer.FileSystem.SpecialDirectories.Desktop, "WSia.lnk")), [Is].False)
+        Assert.That(Registry.CurrentUser.OpenSubKey(ProductKey), [Is].Null)
+    End Sub
 End Class
