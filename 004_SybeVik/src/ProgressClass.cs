@@ -277,10 +277,11 @@ namespace SybeVik
             {
                 System.Threading.Thread.Sleep(5);
                 m_Prog.prog.UpdateMarquee();
-                // Returns without closing the form, leaving it to whoever reads CancelledOP.
+                // Ends the marquee without closing the form, leaving it to whoever reads CancelledOP.
                 if (m_Prog.CancelledOP)
                 {
                     m_CancelledOp = true;
+                    m_MarqueeRunning = false;
                     return;
                 }
                 // The Caption setter may have stored a new text from another thread; it is copied

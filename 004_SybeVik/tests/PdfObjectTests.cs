@@ -29,6 +29,9 @@ namespace SybeVik.Tests
             Assert.That(stats.Widths.Length, Is.EqualTo(256));
             Assert.That(stats.Widths['A'], Is.EqualTo(723));
             Assert.That(stats.Widths[' '], Is.EqualTo(306));
+            // Dustismo's first character map is a Unicode one, passed over for the Macintosh one.
+            stats = new FontFile("/usr/share/fonts/truetype/dustin/Dustismo.ttf").ParseFontFile();
+            Assert.That(stats.Widths['A'], Is.EqualTo(562));
         }
 
         private static string Text(byte[] bytes, int size)

@@ -55,6 +55,7 @@ namespace SybeVik.Tests
             // The click is made on the window's own thread, as a user's would be.
             cancel.Invoke(new MethodInvoker(cancel.PerformClick));
             WaitUntil(() => progress.CancelledOP, "Cancel was not seen");
+            WaitUntil(() => !progress.MarqueeRunning, "the marquee still counts as running");
         }
     }
 }

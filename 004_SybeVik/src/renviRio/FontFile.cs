@@ -84,13 +84,14 @@ public class FontFile
 						f.BaseStream.Position -= 2;
 					}
 				}
-				else
-				{
-					throw new Exception("Font file not supported");
-				}
+				// Any other platform, such as Unicode (0), is passed over.
             
 				f.BaseStream.Position += 6;    // move to the next CMap sub table
             
+			}
+			if (t2 == Type) // neither a Windows nor a Macintosh sub table
+			{
+				throw new Exception("Font file not supported");
 			}
 
 			Type = Endian.BigEndian(f.ReadUInt16());
@@ -143,6 +144,7 @@ public class FontFile
 				}
 			}
 			ret.Widths = FinalWidth;
+			f.Close();
 
             return ret;
         }
