@@ -333,6 +333,7 @@ Public Class frmPre
                 Catch ex As Exception
                 End Try
             End If
+            UninstallKey.Close()
         End If
 
         UninstallKey = HKLMRegKey.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Uninstall\{B489E3A6-B50A-445A-9D13-66A8D262E7BA}", True)
@@ -397,6 +398,7 @@ Public Class frmPre
             UninstallKey.Close()
 
         End If
+        If Not (SZKey Is Nothing) Then SZKey.Close()
 
         Dim strMsg As String
 
@@ -581,10 +583,12 @@ Public Class frmPre
                 Setup.Start()
                 Setup.WaitForExit(600000)
             Catch ex As Exception
+                ' Setup did not start, so there is no process to ask about below.
+                Setup = Nothing
             End Try
             My.Application.DoEvents()
 
-            If Setup.HasExited Then
+            If Setup IsNot Nothing AndAlso Setup.HasExited Then
 
                 Dim strLaunch As String = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & "launch.tmp"
 
@@ -778,6 +782,7 @@ Public Class frmPre
                 DeleteRegistrySubkey(SZKey, "6A3E984BA05BA544D931668A2D267EAB")
             Catch ex As Exception
             End Try
+            SZKey.Close()
         End If
 
 

@@ -149,4 +149,12 @@ Imports Microsoft.Win32
         Assert.That(snapshot(), [Is].EqualTo(installed))
         Assert.That(InstallPath(), [Is].EqualTo(DefaultInstall))
     End Sub
+
+    <Test> Public Sub SetupThatCannotStartEndsWithoutAnError()
+        Dim layout As String = MakeLayout()
+        File.Delete(layout & "setup.exe")
+        RunLauncher(layout, "")
+        Assert.That(m_Output & m_Prompts, Does.Not.Contain("Exception"))
+        Assert.That(InstallPath(), [Is].Null)
+    End Sub
 End Class
