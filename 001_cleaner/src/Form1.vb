@@ -284,6 +284,7 @@ Public Class Form1
             Try
                 DeleteRegistrySubkey(regSubKey, "6A3E984BA05BA544D931668A2D267EAB")
             Catch : End Try
+            regSubKey.Close()
         End If
 
         ' Delete shortcut on desktop
