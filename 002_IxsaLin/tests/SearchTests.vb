@@ -135,6 +135,7 @@ Imports IxsaLin
         Assert.That(search.Results, [Is].EqualTo({10, 196606}))
         Assert.That(search.Result, [Is].EqualTo(196606))
         search.Close()
+        File.Delete(large.Name)
     End Sub
 
     <Test> Public Sub DialogReadsValuesAsHexAndStartsAgainAfterALimitOfNone()
