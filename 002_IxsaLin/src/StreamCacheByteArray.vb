@@ -17,9 +17,8 @@ Public Class StreamCacheByteArray
         End If
         Dim b(CInt(count - 1)) As Byte
         Array.Copy(m_bD, m_Pos, b, 0L, count)
-        Dim retB() As Byte = b
         m_Pos += count
-        Return retB
+        Return b
     End Function
     Public Sub Reset() Implements IStreamCacheStream.Reset
         m_Pos = 0

@@ -11,7 +11,7 @@ Public Class clsSearch
     ''' Grows by one entry per ReturnValue event and becomes a zero-length array on ClearResults.
     ''' </summary>
     Private m_Results() As Integer
-    Private WithEvents vint As frmSearchView
+    Private WithEvents m_SearchView As frmSearchView
     Public ReadOnly Property Results As Integer()
         Get
             Return m_Results
@@ -33,8 +33,8 @@ Public Class clsSearch
     Public Sub SetBinaryData(bData() As Byte)
         If bData Is Nothing Then Exit Sub
         If bData.Length = 0 Then Exit Sub
-        vint.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
-        vint.SearchData = bData
+        m_SearchView.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
+        m_SearchView.SearchData = bData
         m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
     End Sub
     Public Sub SetFileData(szFile As IO.FileStream)
@@ -47,12 +47,12 @@ Public Class clsSearch
             ' position.
             szFile.Seek(0, IO.SeekOrigin.Begin)
             szFile.Read(bD, 0, CInt(szFile.Length))
-            vint.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
-            vint.SearchData = bD
+            m_SearchView.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
+            m_SearchView.SearchData = bD
             m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
         Else
-            vint.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM
-            vint.SearchDataFileStream = szFile
+            m_SearchView.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM
+            m_SearchView.SearchDataFileStream = szFile
             m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM
         End If
     End Sub
@@ -69,15 +69,15 @@ Public Class clsSearch
             If fil.Length < 16777216 Then
                 ReDim bD(0 To CInt(fil.Length - 1))
                 fil.Read(bD, 0, CInt(fil.Length))
-                vint.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
-                vint.SearchData = bD
+                m_SearchView.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
+                m_SearchView.SearchData = bD
                 m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES
                 ' Only the in-memory case closes the stream here; a large file's stream stays open
                 ' for the view until Close.
                 fil.Close()
             Else
-                vint.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM
-                vint.SearchDataFileStream = fil
+                m_SearchView.SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM
+                m_SearchView.SearchDataFileStream = fil
                 m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM
             End If
         Catch
@@ -89,57 +89,57 @@ Public Class clsSearch
     ''' </summary>
     Public Function Show(parent As Form, pos As FormStartPosition) As Search_Errors
         If m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES Then
-            If vint.SearchData Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
-            If vint.SearchData.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
+            If m_SearchView.SearchData Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
+            If m_SearchView.SearchData.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
         Else
             If m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM Then
-                If vint.SearchDataFileStream Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
-                If vint.SearchDataFileStream.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
+                If m_SearchView.SearchDataFileStream Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
+                If m_SearchView.SearchDataFileStream.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
             End If
         End If
         ' Centres on the parent, for example parent width 800 and view width 400 give Left =
         ' parent.Left + 200. Other positions keep the view's current location.
         If pos = FormStartPosition.CenterParent Then
-            Dim tMove As Single = parent.Width - vint.Width
-            vint.Left = CInt(parent.Left + tMove / 2)
-            tMove = parent.Height - vint.Height
-            vint.Top = CInt(parent.Top + tMove / 2)
+            Dim tMove As Single = parent.Width - m_SearchView.Width
+            m_SearchView.Left = CInt(parent.Left + tMove / 2)
+            tMove = parent.Height - m_SearchView.Height
+            m_SearchView.Top = CInt(parent.Top + tMove / 2)
         ElseIf pos = FormStartPosition.CenterScreen Then
             ' Uses only the primary screen's working-area size, measured from 0,0.
-            Dim tMove As Single = My.Computer.Screen.WorkingArea.Width - vint.Width
-            vint.Left = CInt(tMove / 2)
-            tMove = My.Computer.Screen.WorkingArea.Height - vint.Height
-            vint.Top = CInt(tMove / 2)
+            Dim tMove As Single = My.Computer.Screen.WorkingArea.Width - m_SearchView.Width
+            m_SearchView.Left = CInt(tMove / 2)
+            tMove = My.Computer.Screen.WorkingArea.Height - m_SearchView.Height
+            m_SearchView.Top = CInt(tMove / 2)
         End If
-        vint.Show(parent)
+        m_SearchView.Show(parent)
         Return Search_Errors.SEARCH_OK
     End Function
     Public Function ShowDialog(parent As Form, pos As FormStartPosition) As Search_Errors
         If m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_BYTES Then
-            If vint.SearchData Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
-            If vint.SearchData.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
+            If m_SearchView.SearchData Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
+            If m_SearchView.SearchData.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
         Else
             If m_SearchType = frmSearchView.SEARCH_TYPES.SEARCH_FILESTREAM Then
-                If vint.SearchDataFileStream Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
-                If vint.SearchDataFileStream.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
+                If m_SearchView.SearchDataFileStream Is Nothing Then Return Search_Errors.SEARCH_DATA_NOTSET
+                If m_SearchView.SearchDataFileStream.Length = 0 Then Return Search_Errors.SEARCH_DATA_NOTSET
             End If
         End If
-        vint.prog.ColorScheme = GSProgressBar.GSPB_COLORSCHEME.GS_BLUE
+        m_SearchView.prog.ColorScheme = GSProgressBar.GSPB_COLORSCHEME.GS_BLUE
         If pos = FormStartPosition.CenterParent Then
-            Dim tMove As Single = parent.Width - vint.Width
-            vint.Left = CInt(parent.Left + tMove / 2)
-            tMove = parent.Height - vint.Height
-            vint.Top = CInt(parent.Top + tMove / 2)
+            Dim tMove As Single = parent.Width - m_SearchView.Width
+            m_SearchView.Left = CInt(parent.Left + tMove / 2)
+            tMove = parent.Height - m_SearchView.Height
+            m_SearchView.Top = CInt(parent.Top + tMove / 2)
         ElseIf pos = FormStartPosition.CenterScreen Then
-            Dim tMove As Single = My.Computer.Screen.WorkingArea.Width - vint.Width
-            vint.Left = CInt(tMove / 2)
-            tMove = My.Computer.Screen.WorkingArea.Height - vint.Height
-            vint.Top = CInt(tMove / 2)
+            Dim tMove As Single = My.Computer.Screen.WorkingArea.Width - m_SearchView.Width
+            m_SearchView.Left = CInt(tMove / 2)
+            tMove = My.Computer.Screen.WorkingArea.Height - m_SearchView.Height
+            m_SearchView.Top = CInt(tMove / 2)
         End If
         ' Blocks until the view closes, so SearchResultOffset is read only after the user has
         ' finished.
-        vint.ShowDialog(parent)
-        m_Result = vint.SearchResultOffset
+        m_SearchView.ShowDialog(parent)
+        m_Result = m_SearchView.SearchResultOffset
         Return Search_Errors.SEARCH_OK
     End Function
     ''' <summary>
@@ -147,27 +147,27 @@ Public Class clsSearch
     ''' Show still passes the empty-data check.
     ''' </summary>
     Public Sub Close()
-        If vint.SearchDataFileStream Is Nothing = False Then
+        If m_SearchView.SearchDataFileStream Is Nothing = False Then
             Try
-                vint.SearchDataFileStream.Close()
+                m_SearchView.SearchDataFileStream.Close()
             Catch
             End Try
         End If
-        If vint.SearchData Is Nothing = False Then
+        If m_SearchView.SearchData Is Nothing = False Then
             Dim bD(0) As Byte
-            vint.SearchData = bD
+            m_SearchView.SearchData = bD
         End If
     End Sub
-    Private Sub vint_ReturnValue() Handles vint.ReturnValue
+    Private Sub vint_ReturnValue() Handles m_SearchView.ReturnValue
         If m_Results Is Nothing = False Then
             ' Copies the whole array to add one slot for each reported hit.
             ReDim Preserve m_Results(0 To m_Results.Length)
         Else
             ReDim m_Results(0)
         End If
-        m_Results(UBound(m_Results)) = vint.SearchResultOffsetLive
+        m_Results(UBound(m_Results)) = m_SearchView.SearchResultOffsetLive
     End Sub
-    Private Sub vint_ClearResults() Handles vint.ClearResults
+    Private Sub vint_ClearResults() Handles m_SearchView.ClearResults
         ' A bound of -1 gives an empty array, not Nothing, so the next hit takes the Preserve
         ' branch.
         ReDim m_Results(-1)
@@ -177,7 +177,7 @@ Public Class clsSearch
     ''' iValue. If no drive letter matches, nothing is thrown.
     ''' </summary>
     Public Sub New(iValue As Integer)
-        vint = New frmSearchView
+        m_SearchView = New frmSearchView
         Dim x As New IWshRuntimeLibrary.FileSystemObject
         Dim dv As IWshRuntimeLibrary.Drive
         For Each dv In x.Drives
@@ -200,19 +200,13 @@ Public Class clsSearch
         Dim lngN As Long
         Dim ibFromSeg As Long
         Dim ibToSeg As Long
-        Dim ibFirstSeg As Integer = CInt(l1 Mod &H10000)
+        Dim ibLastSegRemainder As Integer = CInt(l1 Mod &H10000)
         ' Segment holding lngOffset, for example 200000 >> 16 = 3, and the start is 3 * 65536 +
         ' 3392 = 200000.
-        Dim ibFirstSegRemainder = CInt(lngOffset >> 16)
-        Dim lngFrom As Long
-        Dim lngTo As Long
+        Dim ibOffsetSeg = CInt(lngOffset >> 16)
         Dim bFound As Boolean
         Dim [iN] As Integer
-        Dim ifrom As Integer
-        Dim iTo As Integer
         Dim lFind As Long
-        Dim bSingleByte As Boolean
-        Dim bSm() As Byte
         Dim progFind As New frmProg
 
         ' An empty pattern has no first byte to look for, so it is never found.
@@ -227,15 +221,14 @@ Public Class clsSearch
             progFind.prog.BringToFront()
             progFind.Show()
         End If
-        If bytFind.Length = 1 Then bSingleByte = True
-        If ibFirstSeg = 0 Then
+        If ibLastSegRemainder = 0 Then
             i = CInt(l1 >> 16)
         Else
             i = CInt((l1 >> 16) + 1)
         End If
         '16 bit segments
-        For lngN = ibFirstSegRemainder To i
-            If lngN = ibFirstSegRemainder Then
+        For lngN = ibOffsetSeg To i
+            If lngN = ibOffsetSeg Then
                 ' The first pass runs from lngOffset through the last byte of the buffer.
                 ibFromSeg = (lngN << 16) + lngOffset Mod 65536
                 ibToSeg = l1
@@ -285,17 +278,11 @@ Public Class clsSearch
         Dim lngN As Long
         Dim ibFromSeg As Long
         Dim ibToSeg As Long
-        Dim ibFirstSeg As Integer = CInt(l1 Mod &H10000)
-        Dim ibFirstSegRemainder = lngOffset >> 16
-        Dim lngFrom As Long
-        Dim lngTo As Long
+        Dim ibLastSegRemainder As Integer = CInt(l1 Mod &H10000)
+        Dim ibOffsetSeg = lngOffset >> 16
         Dim bFound As Boolean
         Dim [iN] As Integer
-        Dim ifrom As Integer
-        Dim iTo As Integer
         Dim lFind As Long
-        Dim bSingleByte As Boolean
-        Dim bSm() As Byte
         Dim progFind As frmProg = Nothing
 
         If bytFind.Length = 0 Then Return -1
@@ -308,15 +295,14 @@ Public Class clsSearch
             progFind.prog.BringToFront()
             progFind.Show()
         End If
-        If bytFind.Length = 1 Then bSingleByte = True
-        If ibFirstSeg = 0 Then
+        If ibLastSegRemainder = 0 Then
             i = CInt(l1 >> 16)
         Else
             i = CInt((l1 >> 16) + 1)
         End If
         '16 bit segments
-        For lngN = CInt(ibFirstSegRemainder) To i
-            If lngN = ibFirstSegRemainder Then
+        For lngN = CInt(ibOffsetSeg) To i
+            If lngN = ibOffsetSeg Then
                 ibFromSeg = (lngN << 16) + lngOffset Mod 65536
                 file.Position = ibFromSeg
                 ibToSeg = l1
@@ -367,7 +353,7 @@ Public Class clsSearch
         Dim i As Integer
 
         For i = 0 To 7
-            bFind(i) = CByte(((lngFind >> (8 * (7 - i))) And &HFF))
+            bFind(i) = CByte((lngFind >> (8 * (7 - i))) And &HFF)
         Next
         Return Find(file, bFind, lngOffset, bProg)
     End Function
@@ -376,7 +362,7 @@ Public Class clsSearch
         Dim i As Integer
 
         For i = 0 To 7
-            bFind(i) = CByte(((lngFind >> (8 * (7 - i))) And &HFF))
+            bFind(i) = CByte((lngFind >> (8 * (7 - i))) And &HFF)
         Next
         Return Find(bD, bFind, lngOffset, bProg)
     End Function
@@ -388,7 +374,7 @@ Public Class clsSearch
         Dim i As Integer
 
         For i = 0 To 3
-            bFind(i) = CByte(((lngFind >> (8 * (3 - i))) And &HFF))
+            bFind(i) = CByte((lngFind >> (8 * (3 - i))) And &HFF)
         Next
         Return Find(file, bFind, lngOffset, bProg)
     End Function
@@ -397,7 +383,7 @@ Public Class clsSearch
         Dim i As Integer
 
         For i = 0 To 3
-            bFind(i) = CByte(((lngFind >> (8 * (3 - i))) And &HFF))
+            bFind(i) = CByte((lngFind >> (8 * (3 - i))) And &HFF)
         Next
         Return Find(bD, bFind, lngOffset, bProg)
     End Function
@@ -410,7 +396,7 @@ Public Class clsSearch
         Dim i As Integer
 
         For i = 0 To 1
-            bFind(i) = CByte(((lngFind >> (8 * (1 - i))) And &HFF))
+            bFind(i) = CByte((lngFind >> (8 * (1 - i))) And &HFF)
         Next
         Return Find(file, bFind, lngOffset, bProg)
     End Function
@@ -419,7 +405,7 @@ Public Class clsSearch
         Dim i As Integer
 
         For i = 0 To 1
-            bFind(i) = CByte(((lngFind >> (8 * (1 - i))) And &HFF))
+            bFind(i) = CByte((lngFind >> (8 * (1 - i))) And &HFF)
         Next
         Return Find(bD, bFind, lngOffset, bProg)
     End Function
@@ -434,21 +420,17 @@ Public Class clsSearch
     ''' characters into "?".
     ''' </summary>
     Public Function Find(file As IO.FileStream, strFind As String, lngOffset As Long, bProg As Boolean, Unicode As Boolean) As Long
-        Dim bFind(0 To strFind.Length - 1) As Byte
-
         If Unicode Then
-            Return Find(file, System.Text.Encoding.Unicode.GetBytes(CStr(strFind)), lngOffset, bProg)
+            Return Find(file, System.Text.Encoding.Unicode.GetBytes(strFind), lngOffset, bProg)
         Else
-            Return Find(file, System.Text.Encoding.ASCII.GetBytes(CStr(strFind)), lngOffset, bProg)
+            Return Find(file, System.Text.Encoding.ASCII.GetBytes(strFind), lngOffset, bProg)
         End If
     End Function
     Public Function Find(bD() As Byte, strFind As String, lngOffset As Long, bProg As Boolean, Unicode As Boolean) As Long
-        Dim bFind(0 To strFind.Length - 1) As Byte
-
         If Unicode Then
-            Return Find(bD, System.Text.Encoding.Unicode.GetBytes(CStr(strFind)), lngOffset, bProg)
+            Return Find(bD, System.Text.Encoding.Unicode.GetBytes(strFind), lngOffset, bProg)
         Else
-            Return Find(bD, System.Text.Encoding.ASCII.GetBytes(CStr(strFind)), lngOffset, bProg)
+            Return Find(bD, System.Text.Encoding.ASCII.GetBytes(strFind), lngOffset, bProg)
         End If
     End Function
 End Class

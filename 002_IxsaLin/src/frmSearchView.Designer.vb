@@ -42,7 +42,7 @@ Partial Class frmSearchView
         Me.chkUnicode = New System.Windows.Forms.CheckBox
         Me.chkCaseInsensitiveString = New System.Windows.Forms.CheckBox
         Me.Label7 = New System.Windows.Forms.Label
-        Me.TextBox2 = New System.Windows.Forms.TextBox
+        Me.txtResultsString = New System.Windows.Forms.TextBox
         Me.Label8 = New System.Windows.Forms.Label
         Me.txtString = New System.Windows.Forms.TextBox
         Me.tabValue = New System.Windows.Forms.TabPage
@@ -53,8 +53,8 @@ Partial Class frmSearchView
         Me.btnSearchValue = New System.Windows.Forms.Button
         Me.GroupBox3 = New System.Windows.Forms.GroupBox
         Me.Label10 = New System.Windows.Forms.Label
-        Me.TextBox4 = New System.Windows.Forms.TextBox
-        Me.CheckBox6 = New System.Windows.Forms.CheckBox
+        Me.txtResultsValue = New System.Windows.Forms.TextBox
+        Me.chkReverseValue = New System.Windows.Forms.CheckBox
         Me.Label11 = New System.Windows.Forms.Label
         Me.txtValue = New System.Windows.Forms.TextBox
         Me.lvwResults = New System.Windows.Forms.ListView
@@ -282,7 +282,7 @@ Partial Class frmSearchView
         Me.GroupBox2.Controls.Add(Me.chkUnicode)
         Me.GroupBox2.Controls.Add(Me.chkCaseInsensitiveString)
         Me.GroupBox2.Controls.Add(Me.Label7)
-        Me.GroupBox2.Controls.Add(Me.TextBox2)
+        Me.GroupBox2.Controls.Add(Me.txtResultsString)
         Me.GroupBox2.Location = New System.Drawing.Point(346, 12)
         Me.GroupBox2.Name = "GroupBox2"
         Me.GroupBox2.Size = New System.Drawing.Size(188, 116)
@@ -319,14 +319,14 @@ Partial Class frmSearchView
         Me.Label7.TabIndex = 2
         Me.Label7.Text = "Max Results"
         '
-        'TextBox2
+        'txtResultsString
         '
-        Me.TextBox2.Location = New System.Drawing.Point(19, 80)
-        Me.TextBox2.MaxLength = 4
-        Me.TextBox2.Name = "TextBox2"
-        Me.TextBox2.Size = New System.Drawing.Size(45, 20)
-        Me.TextBox2.TabIndex = 5
-        Me.TextBox2.Text = "50"
+        Me.txtResultsString.Location = New System.Drawing.Point(19, 80)
+        Me.txtResultsString.MaxLength = 4
+        Me.txtResultsString.Name = "txtResultsString"
+        Me.txtResultsString.Size = New System.Drawing.Size(45, 20)
+        Me.txtResultsString.TabIndex = 5
+        Me.txtResultsString.Text = "50"
         '
         'Label8
         '
@@ -410,8 +410,8 @@ Partial Class frmSearchView
         'GroupBox3
         '
         Me.GroupBox3.Controls.Add(Me.Label10)
-        Me.GroupBox3.Controls.Add(Me.TextBox4)
-        Me.GroupBox3.Controls.Add(Me.CheckBox6)
+        Me.GroupBox3.Controls.Add(Me.txtResultsValue)
+        Me.GroupBox3.Controls.Add(Me.chkReverseValue)
         Me.GroupBox3.Location = New System.Drawing.Point(346, 12)
         Me.GroupBox3.Name = "GroupBox3"
         Me.GroupBox3.Size = New System.Drawing.Size(188, 116)
@@ -428,24 +428,24 @@ Partial Class frmSearchView
         Me.Label10.TabIndex = 2
         Me.Label10.Text = "Max Results"
         '
-        'TextBox4
+        'txtResultsValue
         '
-        Me.TextBox4.Location = New System.Drawing.Point(18, 80)
-        Me.TextBox4.MaxLength = 4
-        Me.TextBox4.Name = "TextBox4"
-        Me.TextBox4.Size = New System.Drawing.Size(46, 20)
-        Me.TextBox4.TabIndex = 5
-        Me.TextBox4.Text = "50"
+        Me.txtResultsValue.Location = New System.Drawing.Point(18, 80)
+        Me.txtResultsValue.MaxLength = 4
+        Me.txtResultsValue.Name = "txtResultsValue"
+        Me.txtResultsValue.Size = New System.Drawing.Size(46, 20)
+        Me.txtResultsValue.TabIndex = 5
+        Me.txtResultsValue.Text = "50"
         '
-        'CheckBox6
+        'chkReverseValue
         '
-        Me.CheckBox6.AutoSize = True
-        Me.CheckBox6.Location = New System.Drawing.Point(18, 22)
-        Me.CheckBox6.Name = "CheckBox6"
-        Me.CheckBox6.Size = New System.Drawing.Size(129, 17)
-        Me.CheckBox6.TabIndex = 3
-        Me.CheckBox6.Text = "Check Reverse Order"
-        Me.CheckBox6.UseVisualStyleBackColor = True
+        Me.chkReverseValue.AutoSize = True
+        Me.chkReverseValue.Location = New System.Drawing.Point(18, 22)
+        Me.chkReverseValue.Name = "chkReverseValue"
+        Me.chkReverseValue.Size = New System.Drawing.Size(129, 17)
+        Me.chkReverseValue.TabIndex = 3
+        Me.chkReverseValue.Text = "Check Reverse Order"
+        Me.chkReverseValue.UseVisualStyleBackColor = True
         '
         'Label11
         '
@@ -672,7 +672,7 @@ Partial Class frmSearchView
     Friend WithEvents btnSearchString As System.Windows.Forms.Button
     Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
     Friend WithEvents Label7 As System.Windows.Forms.Label
-    Friend WithEvents TextBox2 As System.Windows.Forms.TextBox
+    Friend WithEvents txtResultsString As System.Windows.Forms.TextBox
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents txtString As System.Windows.Forms.TextBox
     Friend WithEvents CheckBox1 As System.Windows.Forms.CheckBox
@@ -686,8 +686,8 @@ Partial Class frmSearchView
     Friend WithEvents btnSearchValue As System.Windows.Forms.Button
     Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
     Friend WithEvents Label10 As System.Windows.Forms.Label
-    Friend WithEvents TextBox4 As System.Windows.Forms.TextBox
-    Friend WithEvents CheckBox6 As System.Windows.Forms.CheckBox
+    Friend WithEvents txtResultsValue As System.Windows.Forms.TextBox
+    Friend WithEvents chkReverseValue As System.Windows.Forms.CheckBox
     Friend WithEvents Label11 As System.Windows.Forms.Label
     Friend WithEvents txtValue As System.Windows.Forms.TextBox
     Friend WithEvents btnRemoveHex As System.Windows.Forms.Button

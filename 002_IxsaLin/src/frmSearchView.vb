@@ -216,12 +216,12 @@ Public Class frmSearchView
             btnAddValue.Enabled = False
             btnRemoveValue.Enabled = False
             txtResultsHex.Enabled = False
-            TextBox2.Enabled = False
-            TextBox4.Enabled = False
+            txtResultsString.Enabled = False
+            txtResultsValue.Enabled = False
             chkReverseHex.Enabled = False
             chkUnicode.Enabled = False
             chkCaseInsensitiveString.Enabled = False
-            CheckBox6.Enabled = False
+            chkReverseValue.Enabled = False
             txtString.ReadOnly = True
             txtValue.ReadOnly = True
             lblMaxResultsHex.Visible = False
@@ -291,12 +291,12 @@ Public Class frmSearchView
             btnAddValue.Enabled = False
             btnRemoveValue.Enabled = False
             txtResultsHex.Enabled = False
-            TextBox2.Enabled = False
-            TextBox4.Enabled = False
+            txtResultsString.Enabled = False
+            txtResultsValue.Enabled = False
             chkReverseHex.Enabled = False
             chkUnicode.Enabled = False
             chkCaseInsensitiveString.Enabled = False
-            CheckBox6.Enabled = False
+            chkReverseValue.Enabled = False
             txtValue.ReadOnly = True
             txtHexBytes.ReadOnly = True
             lblMaxResultsHex.Visible = False
@@ -353,7 +353,7 @@ Public Class frmSearchView
             btnGoTo.Enabled = False
             btnClose.Enabled = False
             txtValue.ReadOnly = True
-            CheckBox6.Enabled = False
+            chkReverseValue.Enabled = False
             txtValue.ReadOnly = True
             btnSearchString.Enabled = False
             btnAddString.Enabled = False
@@ -362,12 +362,12 @@ Public Class frmSearchView
             btnAddHex.Enabled = False
             btnRemoveHex.Enabled = False
             txtResultsHex.Enabled = False
-            TextBox2.Enabled = False
-            TextBox4.Enabled = False
+            txtResultsString.Enabled = False
+            txtResultsValue.Enabled = False
             chkReverseHex.Enabled = False
             chkUnicode.Enabled = False
             chkCaseInsensitiveString.Enabled = False
-            CheckBox6.Enabled = False
+            chkReverseValue.Enabled = False
             txtString.ReadOnly = True
             txtHexBytes.ReadOnly = True
             lblMaxResultsHex.Visible = False
@@ -391,7 +391,7 @@ Public Class frmSearchView
         btnClose.Enabled = True
 
         txtValue.ReadOnly = False
-        CheckBox6.Enabled = True
+        chkReverseValue.Enabled = True
         Dim Value As String = modGen.StripSpaces(txtValue.Text)
         ' disable add if the search value is empty
         If Value.Length > 0 Then
@@ -731,7 +731,7 @@ Public Class frmSearchView
             Next
 
         ElseIf searchtabtype = 2 Then ' number
-            If CheckBox6.Checked = False Then
+            If chkReverseValue.Checked = False Then
                 ReDim m_SearchItems(lstSearchesValue.Items.Count - 1)
             Else
                 ReDim m_SearchItems((lstSearchesValue.Items.Count * 2) - 1)
@@ -740,7 +740,7 @@ Public Class frmSearchView
             Dim lcounter As Integer
             For lcounter = 0 To lstSearchesValue.Items.Count - 1
                 szTmp = CStr(lstSearchesValue.Items.Item(lcounter))
-                If CheckBox6.Checked = True Then
+                If chkReverseValue.Checked = True Then
                     lcounter = lcounter * 2
                 End If
                 ' BitConverter yields the four little-endian bytes of the Int32 that Val reads from
@@ -757,7 +757,7 @@ Public Class frmSearchView
                     End If
                 Next
                 m_SearchItems(lcounter).szBytes = szTmp
-                If CheckBox6.Checked Then
+                If chkReverseValue.Checked Then
 
                     szTmp = ""
                     For li = 0 To (m_SearchItems(lcounter).szBytes.Length + 1) \ 3 - 1
@@ -1084,7 +1084,7 @@ Public Class frmSearchView
             prog.Maximum = 1000
             prog.Value = 0
             m_iPos = 0
-            m_MaxResults = CInt(Val(TextBox2.Text))
+            m_MaxResults = CInt(Val(txtResultsString.Text))
             If m_MaxResults > 0 Then
 
 
@@ -1129,7 +1129,7 @@ Public Class frmSearchView
             prog.Maximum = 1000
             prog.Value = 0
             m_iPos = 0
-            m_MaxResults = CInt(Val(TextBox4.Text))
+            m_MaxResults = CInt(Val(txtResultsValue.Text))
 
             If m_MaxResults > 0 Then
 

@@ -162,12 +162,12 @@ Imports IxsaLin
                                             GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ctl("txtValue"), {New KeyEventArgs(Keys.D5)})
                                             CType(ctl("btnAddValue"), Button).PerformClick()
                                         Next
-                                        CType(ctl("CheckBox6"), CheckBox).Checked = True
-                                        ctl("TextBox4").Text = "0"
+                                        CType(ctl("chkReverseValue"), CheckBox).Checked = True
+                                        ctl("txtResultsValue").Text = "0"
                                         btnSearch.PerformClick()
                                         afterNone = btnSearch.Text
                                         If afterNone <> "Start Search" Then view.Close() : Return
-                                        ctl("TextBox4").Text = "50"
+                                        ctl("txtResultsValue").Text = "50"
                                         btnSearch.PerformClick()
                                     ElseIf btnSearch.Text = "Start Search" Then
                                         driver.Stop()
