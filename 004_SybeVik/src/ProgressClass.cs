@@ -41,13 +41,11 @@ namespace SybeVik
                 {
                     if (!value)
                     {
-                        StdSubNoParams MethodInvoker = HideForm;
-                        m_Prog.BeginInvoke(MethodInvoker);
+                        m_Prog.BeginInvoke(new StdSubNoParams(HideForm));
                     }
                     else
                     {
-                        StdSubNoParams MethodInvoker = ShowForm;
-                        m_Prog.BeginInvoke(MethodInvoker);
+                        m_Prog.BeginInvoke(new StdSubNoParams(ShowForm));
                     }
                 }
                 else
@@ -89,10 +87,9 @@ namespace SybeVik
                     {
                         try
                         {
-                            StdSubNoParams MethodInvoker = UpdateFormLabel;
                             // Invoke blocks until the UI thread runs UpdateFormLabel; errors, such
                             // as a closed form, are ignored.
-                            m_Prog.Label.Invoke(MethodInvoker);
+                            m_Prog.Label.Invoke(new StdSubNoParams(UpdateFormLabel));
                         }
                         catch (System.Exception)
                         {
@@ -184,14 +181,13 @@ namespace SybeVik
 
         public void RefreshLabel()
         {
-            if ((m_Prog != null))
+            if (m_Prog != null)
             {
                 if (m_Prog.Label.InvokeRequired)
                 {
-                    StdSubNoParams MethodInvoker = RefreshFormLabel;
                     try
                     {
-                        m_Prog.Label.Invoke(MethodInvoker);
+                        m_Prog.Label.Invoke(new StdSubNoParams(RefreshFormLabel));
                     }
                     catch (System.Exception)
                     {
@@ -209,14 +205,13 @@ namespace SybeVik
 
         public void RefreshCancelButton()
         {
-            if ((m_Prog != null))
+            if (m_Prog != null)
             {
                 if (m_Prog.btnCancel.InvokeRequired)
                 {
-                    StdSubNoParams MethodInvoker = RefreshFormButton;
                     try
                     {
-                        m_Prog.btnCancel.Invoke(MethodInvoker);
+                        m_Prog.btnCancel.Invoke(new StdSubNoParams(RefreshFormButton));
                     }
                     catch (System.Exception)
                     {
@@ -237,11 +232,11 @@ namespace SybeVik
         {
             //Turn on the value style
             m_Prog = new frmProg();
-            m_Prog.prog.Mode = SybeVik.GSProgressBar.GSPB_MODES.GS_VALUE;
+            m_Prog.prog.Mode = GSProgressBar.GSPB_MODES.GS_VALUE;
             // Centres on the primary screen bounds, e.g. 1920 wide and a 400 wide form gives X =
             // 960 - 200 = 760.
-            m_Prog.Location = new System.Drawing.Point((int)System.Math.Round((My.MyProject.Computer.Screen.Bounds.Width / 2.0 - m_Prog.Width / 2.0)),
-                (int)System.Math.Round((My.MyProject.Computer.Screen.Bounds.Height / 2.0 - m_Prog.Height / 2.0)));
+            m_Prog.Location = new System.Drawing.Point((int)System.Math.Round(My.MyProject.Computer.Screen.Bounds.Width / 2.0 - m_Prog.Width / 2.0),
+                (int)System.Math.Round(My.MyProject.Computer.Screen.Bounds.Height / 2.0 - m_Prog.Height / 2.0));
             m_Prog.Label.Text = m_Caption;
             m_Prog.Show();
             RefreshLabel();
@@ -264,8 +259,8 @@ namespace SybeVik
 
             //Set position of Progress bar
             m_Prog.KeepOnTop = true;
-            m_Prog.prog.Mode = SybeVik.GSProgressBar.GSPB_MODES.GS_MARQUEE;
-            m_Prog.Location = new System.Drawing.Point((int)System.Math.Round((My.MyProject.Computer.Screen.Bounds.Width / 2.0 - m_Prog.Width / 2.0)), (int)System.Math.Round((My.MyProject.Computer.Screen.Bounds.Height / 2.0 - m_Prog.Height / 2.0)));
+            m_Prog.prog.Mode = GSProgressBar.GSPB_MODES.GS_MARQUEE;
+            m_Prog.Location = new System.Drawing.Point((int)System.Math.Round(My.MyProject.Computer.Screen.Bounds.Width / 2.0 - m_Prog.Width / 2.0), (int)System.Math.Round(My.MyProject.Computer.Screen.Bounds.Height / 2.0 - m_Prog.Height / 2.0));
             m_Prog.Label.Text = m_Caption;
             m_Prog.Show();
             m_Prog.prog.StartMarquee(0);
@@ -273,7 +268,7 @@ namespace SybeVik
 
             // Ends when StopMarquee clears the flag or the cancel button is pressed; the 5 ms
             // sleep sets the animation step rate.
-            while (m_MarqueeRunning == true)
+            while (m_MarqueeRunning)
             {
                 System.Threading.Thread.Sleep(5);
                 m_Prog.prog.UpdateMarquee();

@@ -25,7 +25,7 @@ namespace SybeVik.renviRio
             contentDictStart = string.Format("{0} 0 obj<</Length {1} /Length1 {1}\r\n>>stream\r\n",objectNum,contentStream.Length);
            
 
-            contentDictEnd = string.Format("\r\n\r\nendstream\r\nendobj\r\n");
+            contentDictEnd = "\r\n\r\nendstream\r\nendobj\r\n";
 
             byte[] sbBytes = GetUTF8Bytes(contentDictStart, filePos, ref size);
             int tmpLength = sbBytes.Length - 1;
@@ -34,7 +34,7 @@ namespace SybeVik.renviRio
             byte[] contentBytes = System.Text.Encoding.Unicode.GetBytes(contentDictEnd);
             var code1 = System.Text.Encoding.GetEncoding(1252);
             var bytes = System.Text.Encoding.Convert(Encoding.Unicode, code1, contentBytes);
-            size = (int)(size + contentStream.Length + bytes.Length);
+            size = size + contentStream.Length + bytes.Length;
             tmpLength = sbBytes.Length - 1;
             System.Array.Resize(ref sbBytes, tmpLength + bytes.Length + 1);
             System.Array.Copy(bytes, 0, sbBytes, tmpLength, bytes.Length);

@@ -17,7 +17,7 @@ public class FontFile
 				f = new BinaryReader(File.Open(fName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite));
 			}
 
-			catch (System.Exception x)
+			catch (System.Exception)
 			{
 				throw new System.Exception("File does not exist");
 				  
@@ -30,7 +30,7 @@ public class FontFile
 		{
 			uint OffSet;
 			ushort[] CmapLines;
-			ushort NumberCmapLines;
+			ushort NumberOfHMetrics;
 			int Type;
             FontStats ret = new FontStats();
 
@@ -40,14 +40,14 @@ public class FontFile
 			f.BaseStream.Position = (FindTable("hhea") + 4); // Get ascender height
             ret.Ascent = (int)Math.Round((double)Endian.BigEndian(f.ReadUInt16()) / UnitsPerEM * 1000);
             ret.Descent = Endian.BigEndian(f.ReadInt16());
-			ret.Descent = (int)Math.Round(((double)(ret.Descent)) / UnitsPerEM * 1000);
+			ret.Descent = (int)Math.Round((double)ret.Descent / UnitsPerEM * 1000);
 
 			f.BaseStream.Position += 2; // skip line gap
 			ret.maxwidth = (UInt16)Math.Round((double)Endian.BigEndian(f.ReadUInt16()) / UnitsPerEM * 1000);
 
 			f.BaseStream.Position += 22;
           
-			NumberCmapLines = Endian.BigEndian(f.ReadUInt16()); // get the number of horizontal metric entries
+			NumberOfHMetrics = Endian.BigEndian(f.ReadUInt16()); // get the number of horizontal metric entries
 
 			f.BaseStream.Position = (FindTable("cmap") + 2);   
 			Type = Endian.BigEndian(f.ReadUInt16());
@@ -114,9 +114,9 @@ public class FontFile
 
 			
 			// MetricsTable parsing
-            f.BaseStream.Position = (int)FindTable("hmtx");
+            f.BaseStream.Position = FindTable("hmtx");
 
-			ushort[] HorizMetricsList = new ushort[NumberCmapLines];
+			ushort[] HorizMetricsList = new ushort[NumberOfHMetrics];
 			OffSet = 0;
 
 			for (t2 = 0; t2 < HorizMetricsList.Length; t2 += 1)
@@ -127,18 +127,17 @@ public class FontFile
 				OffSet = (OffSet + HorizMetricsList[t2]);
 			}
 
-            ret.avgwidth = (uint)((int)Math.Round(((double)(OffSet / NumberCmapLines) / UnitsPerEM * 1000)));
+            ret.avgwidth = (uint)Math.Round((double)(OffSet / NumberOfHMetrics) / UnitsPerEM * 1000);
 
-			int[] FinalWidth = new int[(CmapLines.Length - 1 + 1)];
+			int[] FinalWidth = new int[CmapLines.Length];
 
-			int tot = (CmapLines.Length - 1);
-			for (t2 = 0; t2 <= tot; t2 += 1)
+			for (t2 = 0; t2 < CmapLines.Length; t2 += 1)
 			{
 				try
 				{
 					FinalWidth[t2] = (int)Math.Round((double)(HorizMetricsList[CmapLines[t2]]) / UnitsPerEM * 1000);
 				}
-				catch(Exception e)
+				catch (Exception)
 				{
 					FinalWidth[t2] = (int)Math.Round((double)(HorizMetricsList[HorizMetricsList.Length - 1]) / UnitsPerEM * 1000);
 				}
@@ -171,37 +170,37 @@ public class FontFile
             ushort[] idRangeOffset;
             f.BaseStream.Position = f.BaseStream.Position + 4;
 
-            int SegCountx2 = (int)(Endian.BigEndian(f.ReadUInt16()) / 2);
+            int SegCount = Endian.BigEndian(f.ReadUInt16()) / 2;
             f.BaseStream.Position = f.BaseStream.Position + 6;
 
             CmapLines = new ushort[256]; // Maximum of 256 characters will be handled
-            endCount = new ushort[SegCountx2];
-            for (int t = 0; t < SegCountx2; t += 1)
+            endCount = new ushort[SegCount];
+            for (int t = 0; t < SegCount; t += 1)
             {
                 endCount[t] = Endian.BigEndian(f.ReadUInt16());
             }
 
             f.BaseStream.Position = f.BaseStream.Position + 2; // skipping reservedPad
-            startCount = new ushort[SegCountx2];
-            for (int t = 0; t < SegCountx2; t += 1)
+            startCount = new ushort[SegCount];
+            for (int t = 0; t < SegCount; t += 1)
             {
                 startCount[t] = Endian.BigEndian(f.ReadUInt16());
             }
 
-            idDelta = new short[SegCountx2];
-            for (int t = 0; t < SegCountx2; t += 1)
+            idDelta = new short[SegCount];
+            for (int t = 0; t < SegCount; t += 1)
             {
                 idDelta[t] = Endian.BigEndian(f.ReadInt16());
             }
 
-            idRangeOffset = new ushort[SegCountx2];
-            for (int t = 0; t < SegCountx2; t += 1)
+            idRangeOffset = new ushort[SegCount];
+            for (int t = 0; t < SegCount; t += 1)
             {
                 idRangeOffset[t] = Endian.BigEndian(f.ReadUInt16());
             }
 
             int Last = 0;
-            for (int x = 0; x < SegCountx2; x += 1)
+            for (int x = 0; x < SegCount; x += 1)
             {
                 if (startCount[x] > 255) // Only applies to fonts with greater than 255 characters
                     break;
@@ -212,7 +211,7 @@ public class FontFile
                     {
                         if (c <= 255)
                         {
-                            CmapLines[c] = (ushort)(c - startCount[x] + idRangeOffset[x] / 2 - (SegCountx2 - x - 1));
+                            CmapLines[c] = (ushort)(c - startCount[x] + idRangeOffset[x] / 2 - (SegCount - x - 1));
                             if (CmapLines[c] > Last)
                                 Last = CmapLines[c];
                         }
@@ -237,7 +236,7 @@ public class FontFile
                 }
             }
 
-            for (int x = 0; x < SegCountx2; x += 1)
+            for (int x = 0; x < SegCount; x += 1)
             {
                 if (startCount[x] > 255) // Only applies to fonts with greater than 255 characters
                     break;
@@ -268,15 +267,14 @@ public class FontFile
         {
             // got through the file until the end of the table directory has been reached: 16 bytes per entry
 
-            while (CurrentFontByte != Microsoft.VisualBasic.Strings.Asc(Microsoft.VisualBasic.Strings.Left(TableName, 1)))
+            while (CurrentFontByte != TableName[0])
             {
                 f.BaseStream.Position+=15;
                 CurrentFontByte = f.ReadByte();
             }
             f.BaseStream.Position-=1;
 
-            if (Microsoft.VisualBasic.CompilerServices.Operators.CompareString(
-                System.Text.Encoding.ASCII.GetString(f.ReadBytes(4)), TableName, false) == 0)
+            if (System.Text.Encoding.ASCII.GetString(f.ReadBytes(4)) == TableName)
             {
               f.BaseStream.Position+=4;  // CheckSum
                 return  (int)Endian.BigEndian(f.ReadUInt32());

@@ -46,7 +46,7 @@ namespace SybeVik.renviRio
 
 
                 }
-                catch (Exception x)
+                catch (Exception)
                 {
                     throw new Exception(string.Format("Error opening/reading from '{0}'", ImagePath));
 
