@@ -51,8 +51,8 @@ Imports IWshRuntimeLibrary
     ''' </summary>
     Private Sub Installer1_AfterInstall(ByVal sender As Object, ByVal e As System.Configuration.Install.InstallEventArgs) Handles Me.AfterInstall
 
-        Dim foo As String
-        Dim bFLARAI As Boolean = False
+        Dim szLaunchAfterInstall As String
+        Dim bLaunchAfterInstall As Boolean = False
         Dim regKey As Microsoft.Win32.RegistryKey
         Dim szAppData As String
         Dim szDTS As String
@@ -61,7 +61,7 @@ Imports IWshRuntimeLibrary
         Dim szLaunchTmpFile As String
 
         szDTS = Context.Parameters("dts")
-        foo = Context.Parameters("blob")
+        szLaunchAfterInstall = Context.Parameters("blob")
         Dim sLoc As String = Context.Parameters("targ")
         Dim sLocSource As String = Context.Parameters("sourc")
         szAppData = Context.Parameters("appd")
@@ -75,8 +75,7 @@ Imports IWshRuntimeLibrary
             If szDTS = "1" Then
                 'User chose to create a desktop shortcut
                 Try
-                    Dim bF As Boolean
-                    bF = CreateShortCut("WSia", My.Computer.FileSystem.SpecialDirectories.Desktop _
+                    CreateShortCut("WSia", My.Computer.FileSystem.SpecialDirectories.Desktop _
                     , sLoc & "WSIA.exe", Path.GetDirectoryName(sLoc))
                 Catch
                 End Try
@@ -100,8 +99,7 @@ Imports IWshRuntimeLibrary
             ' existed, and CreateShortCut returns False if the folder is gone.
             My.Computer.FileSystem.DeleteFile(szStartMenuPrograms & IO.Path.DirectorySeparatorChar & "Windows Search Index Analyzer.lnk")
             Try
-                Dim bF As Boolean
-                bF = CreateShortCut("Windows Search Index Analyzer", szStartMenuPrograms _
+                CreateShortCut("Windows Search Index Analyzer", szStartMenuPrograms _
                 , sLoc & "WSIA.exe", Path.GetDirectoryName(sLoc))
             Catch
             End Try
@@ -128,13 +126,13 @@ Imports IWshRuntimeLibrary
 
         ' Only "1" sets the flag. Any other value, or none, deletes a launch.tmp left from an
         ' earlier run.
-        If Not (foo Is Nothing) Then
-            If foo = "1" Then
-                bFLARAI = True
+        If Not (szLaunchAfterInstall Is Nothing) Then
+            If szLaunchAfterInstall = "1" Then
+                bLaunchAfterInstall = True
             End If
         End If
 
-        If bFLARAI Then
+        If bLaunchAfterInstall Then
             Dim fs As FileStream = New FileStream(szLaunchTmpFile, FileMode.Create, FileAccess.ReadWrite)
             Dim fsout As New StreamWriter(fs)
             fsout.WriteLine(sLoc)

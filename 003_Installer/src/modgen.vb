@@ -73,7 +73,7 @@ Module modgen
         ' HRESULT (CALLBACK *PFTASKDIALOGCALLBACK) (HWND hwnd,
         ' UINT uNotification, WPARAM wParam, LPARAM lParam,
         ' LONG_PTR dwRefData);
-        Dim pfCallback As MyDelegate
+        Dim pfCallback As TaskDialogCallback
         Dim lpCallbackData As Long
         Dim cxWidth As UInteger
     End Structure
@@ -159,7 +159,7 @@ Module modgen
                 ByRef pnRadioButton As Integer, _
                 ByRef fVerifyChecked As Boolean) As Integer
     'Delegate to handle events notified by the dialog
-    Public Delegate Function MyDelegate( _
+    Public Delegate Function TaskDialogCallback( _
         ByVal hWnd As IntPtr, _
         ByVal uNotification As UInteger, _
         ByVal wParam As Integer, _
@@ -178,8 +178,8 @@ Module modgen
             MsgBox("NOT VISTA")
             Return VISTA_DIALOG_RESPONSE.BUTTON_ERROR 'No Vista OS
         End If
-        ' ic receives the pressed button's ID through the ByRef argument.
-        Dim Result As Integer, iWin As Integer, ic As Integer
+        ' iButtonPressed receives the pressed button's ID through the ByRef argument.
+        Dim Result As Integer, iCommonButtons As Integer, iButtonPressed As Integer
         Dim pszIcon As UInteger
         ' Any icon without a branch here, including OWN_ICON, leaves pszIcon at 0, which is the
         ' same as NO_ICON.
@@ -198,47 +198,47 @@ Module modgen
         End If
 
         ' The VISTA_BUTTONS values equal the TDCBF flags, so each test copies one bit and drops
-        ' any other bits. For example, YES_BUTTON Or NO_BUTTON = 6 gives iWin = 6.
-        iWin = 0
+        ' any other bits. For example, YES_BUTTON Or NO_BUTTON = 6 gives iCommonButtons = 6.
+        iCommonButtons = 0
         If ((iButtons And TDCBF_CANCEL_BUTTON) > 0) Then
-            iWin = iWin Or TDCBF_CANCEL_BUTTON
+            iCommonButtons = iCommonButtons Or TDCBF_CANCEL_BUTTON
         End If
         If ((iButtons And TDCBF_CLOSE_BUTTON) > 0) Then
-            iWin = iWin Or TDCBF_CLOSE_BUTTON
+            iCommonButtons = iCommonButtons Or TDCBF_CLOSE_BUTTON
         End If
 
         If ((iButtons And TDCBF_NO_BUTTON) > 0) Then
-            iWin = iWin Or TDCBF_NO_BUTTON
+            iCommonButtons = iCommonButtons Or TDCBF_NO_BUTTON
         End If
 
         If ((iButtons And TDCBF_OK_BUTTON) > 0) Then
-            iWin = iWin Or TDCBF_OK_BUTTON
+            iCommonButtons = iCommonButtons Or TDCBF_OK_BUTTON
         End If
 
         If ((iButtons And TDCBF_RETRY_BUTTON) > 0) Then
-            iWin = iWin Or TDCBF_RETRY_BUTTON
+            iCommonButtons = iCommonButtons Or TDCBF_RETRY_BUTTON
         End If
 
         If ((iButtons And TDCBF_YES_BUTTON) > 0) Then
-            iWin = iWin Or TDCBF_YES_BUTTON
+            iCommonButtons = iCommonButtons Or TDCBF_YES_BUTTON
         End If
 
         'parameters to be suited to your convenience
-        Result = TaskDialog(hWndParent, 0, szTitle, szHeading, szText, iWin, pszIcon, ic)
-        ' A Result of 0 is S_OK, and only then is ic meaningful. Any other HRESULT, or a button ID
-        ' not listed below, returns BUTTON_ERROR.
-        If Result = 0 Then 'Result of S_OK and ic = 1 The user pressed enter, ALT+F4, Esc, or the close button on the window.
-            If ic = IDOK Then
+        Result = TaskDialog(hWndParent, 0, szTitle, szHeading, szText, iCommonButtons, pszIcon, iButtonPressed)
+        ' A Result of 0 is S_OK, and only then is iButtonPressed meaningful. Any other HRESULT, or a
+        ' button ID not listed below, returns BUTTON_ERROR.
+        If Result = 0 Then 'Result of S_OK and iButtonPressed = 1 The user pressed enter, ALT+F4, Esc, or the close button on the window.
+            If iButtonPressed = IDOK Then
                 Return VISTA_DIALOG_RESPONSE.OK_BUTTON
-            ElseIf ic = IDCANCEL Then
+            ElseIf iButtonPressed = IDCANCEL Then
                 Return VISTA_DIALOG_RESPONSE.CANCEL_BUTTON
-            ElseIf ic = IDCLOSE Then
+            ElseIf iButtonPressed = IDCLOSE Then
                 Return VISTA_DIALOG_RESPONSE.CLOSE_BUTTON
-            ElseIf ic = IDYES Then
+            ElseIf iButtonPressed = IDYES Then
                 Return VISTA_DIALOG_RESPONSE.YES_BUTTON
-            ElseIf ic = IDNO Then
+            ElseIf iButtonPressed = IDNO Then
                 Return VISTA_DIALOG_RESPONSE.NO_BUTTON
-            ElseIf ic = IDRETRY Then
+            ElseIf iButtonPressed = IDRETRY Then
                 Return VISTA_DIALOG_RESPONSE.RETRY_BUTTON
             Else
                 Return VISTA_DIALOG_RESPONSE.BUTTON_ERROR
