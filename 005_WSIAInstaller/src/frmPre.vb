@@ -31,7 +31,7 @@ Public Class frmPre
     ''' <summary>Hyperlink callback.</summary>
     ''' <returns>Returns S_OK in all cases.</returns>
     ''' <remarks>You can change the return value to S_FALSE to prevent TDN_NAVIGATE event from being processed.</remarks>
-    Public Delegate Function MyDelegate(ByVal hWnd As IntPtr, ByVal uNotification As UInt32, ByVal wParam As Int32, ByVal lparam As Int32, ByVal dwRefData As IntPtr) As IntPtr
+    Public Delegate Function TaskDialogCallback(ByVal hWnd As IntPtr, ByVal uNotification As UInt32, ByVal wParam As Int32, ByVal lparam As Int32, ByVal dwRefData As IntPtr) As IntPtr
 
     <System.Runtime.InteropServices.StructLayout(System.Runtime.InteropServices.LayoutKind.Sequential, _
   CharSet:=System.Runtime.InteropServices.CharSet.Unicode)> _
@@ -65,7 +65,7 @@ Public Class frmPre
         Public pszCollapsedControlText As String
         Public hFooterIcon As IntPtr
         Public pszFooter As String
-        Public pfCallback As MyDelegate
+        Public pfCallback As TaskDialogCallback
         Public lpCallbackData As Int64
         Public cxWidth As UInt32
     End Structure
@@ -209,7 +209,7 @@ Public Class frmPre
         Dim iBuild, iBuildNew As Integer
         Dim fvi As System.Diagnostics.FileVersionInfo
 
-        Dim strPreviousAppData As String = ""
+        Dim strPreviousInstaller As String = ""
 
         Dim strPreviousPath As String = ""
 
@@ -217,7 +217,7 @@ Public Class frmPre
 
         Dim strAppData As String = ""
 
-        Dim str() As String
+        Dim szFiles() As String
 
         Dim Setup As System.Diagnostics.Process
 
@@ -234,30 +234,30 @@ Public Class frmPre
             szPath = szPath & IO.Path.DirectorySeparatorChar
         End If
 
-        ReDim str(9)
-        str(0) = "WSIA Installer.exe"
-        str(1) = "PreSet.exe"
-        str(2) = "setup.exe.manifest"
-        str(3) = "setup.exe"
-        str(4) = "WSIA Setup.msi"
-        str(5) = "new.tmp"
-        str(6) = "cleaner.exe"
-        str(7) = "WSIA Installer.exe.manifest"
-        str(8) = "new2.tmp"
-        str(9) = "new3.tmp"
+        ReDim szFiles(9)
+        szFiles(0) = "WSIA Installer.exe"
+        szFiles(1) = "PreSet.exe"
+        szFiles(2) = "setup.exe.manifest"
+        szFiles(3) = "setup.exe"
+        szFiles(4) = "WSIA Setup.msi"
+        szFiles(5) = "new.tmp"
+        szFiles(6) = "cleaner.exe"
+        szFiles(7) = "WSIA Installer.exe.manifest"
+        szFiles(8) = "new2.tmp"
+        szFiles(9) = "new3.tmp"
 
 
 
         fvi = Nothing
         Try
-            fvi = FileVersionInfo.GetVersionInfo(szPath & str(5))
+            fvi = FileVersionInfo.GetVersionInfo(szPath & szFiles(5))
         Catch ex As Exception
         End Try
 
         Dim asm As System.Reflection.Assembly
-        If My.Computer.FileSystem.FileExists(szPath & str(5)) Then
+        If My.Computer.FileSystem.FileExists(szPath & szFiles(5)) Then
             asm = Nothing
-            Dim verNew As Version = Me.GetFileVersion(szPath & str(5), asm)
+            Dim verNew As Version = Me.GetFileVersion(szPath & szFiles(5), asm)
             If verNew IsNot Nothing Then
                 iBuildNew = verNew.Build
             End If
@@ -281,7 +281,7 @@ Public Class frmPre
                     strPreviousPath = strPreviousPath & IO.Path.DirectorySeparatorChar
                 End If
 
-                strPreviousAppData = strPreviousPath & "Installer.exe"
+                strPreviousInstaller = strPreviousPath & "Installer.exe"
 
                 If Not (My.Computer.FileSystem.DirectoryExists(strPreviousPath)) Then
                     'user has pointed us to a non-existent path in the registry
@@ -317,7 +317,7 @@ Public Class frmPre
             strPreviousPath = strPreviousPath & "Tortetro" & IO.Path.DirectorySeparatorChar & "Windows Search index analyzer" & IO.Path.DirectorySeparatorChar
 
 
-            strPreviousAppData = strPreviousPath & "Installer.exe"
+            strPreviousInstaller = strPreviousPath & "Installer.exe"
 
         End If
 
@@ -326,7 +326,7 @@ Public Class frmPre
         'try to remove any/all references to the old install using MSI...
         UninstallKey = HKLMRegKey.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Uninstall\{EA582368-62CE-499D-B641-A3A52CB6D537}", True)
 
-        If Not UninstallKey Is Nothing = True Then
+        If UninstallKey IsNot Nothing Then
             If My.Computer.FileSystem.DirectoryExists(strPreviousPath) Then
                 Try
                     My.Computer.FileSystem.DeleteDirectory(strPreviousPath, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -343,7 +343,7 @@ Public Class frmPre
             UninstallKey = HKLMRegKey.OpenSubKey("Software\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall\{B489E3A6-B50A-445A-9D13-66A8D262E7BA}", True)
         End If
 
-        If Not UninstallKey Is Nothing = True Then
+        If UninstallKey IsNot Nothing Then
 
             bPreviousInstall = True
 
@@ -414,10 +414,10 @@ Public Class frmPre
 
             If My.Computer.Info.OSVersion.Substring(0, 1) = "6" Then
 
-                Dim resButton As VISTA_DIALOG_RESPONSE = Me.ShowTaskDialog(IntPtr.Zero, "WSia", strHeading, strMsg, VISTA_BUTTONS.OK_BUTTON, VISTA_ICONS.INFORMATION_ICON)
+                Me.ShowTaskDialog(IntPtr.Zero, "WSia", strHeading, strMsg, VISTA_BUTTONS.OK_BUTTON, VISTA_ICONS.INFORMATION_ICON)
                 fSafe = False
             Else
-                Dim btn As MsgBoxResult = MsgBox(strMsg, MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, strHeading)
+                MsgBox(strMsg, MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, strHeading)
                 fSafe = False
             End If
         End If
@@ -501,9 +501,9 @@ Public Class frmPre
 
 
                         If My.Computer.Info.OSVersion.Substring(0, 1) = "6" Then
-                            Dim resButton As VISTA_DIALOG_RESPONSE = Me.ShowTaskDialog(IntPtr.Zero, "WSia", strHeading1, strMsg1, VISTA_BUTTONS.OK_BUTTON, VISTA_ICONS.INFORMATION_ICON)
+                            Me.ShowTaskDialog(IntPtr.Zero, "WSia", strHeading1, strMsg1, VISTA_BUTTONS.OK_BUTTON, VISTA_ICONS.INFORMATION_ICON)
                         Else
-                            Dim btn As MsgBoxResult = MsgBox(strMsg1, MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, strHeading1)
+                            MsgBox(strMsg1, MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, strHeading1)
                         End If
                         fSafe = False
                     Catch ex As Exception
@@ -523,19 +523,16 @@ Public Class frmPre
 
                 'we've selected to upgrade, so remove the existing MSI if present..
 
-                If My.Computer.FileSystem.FileExists(strPreviousAppData) Then
+                If My.Computer.FileSystem.FileExists(strPreviousInstaller) Then
                     Try
 
                         Dim Uninstall As Process = New Process
-                        Dim strExe As String
-                        strExe = "msiexec.exe"
-
-                        Uninstall.StartInfo.FileName = strExe
+                        Uninstall.StartInfo.FileName = "msiexec.exe"
                         Uninstall.StartInfo.Arguments = "/uninstall {B489E3A6-B50A-445A-9D13-66A8D262E7BA} /quiet"
                         Uninstall.Start()
                         Uninstall.WaitForExit(180000)
                     Catch ex As Exception
-                        MsgBox(ex.Message.ToString)
+                        MsgBox(ex.Message)
                     End Try
 
                 Else
@@ -550,8 +547,7 @@ Public Class frmPre
                         Dim cleanerx64 As String = My.Application.Info.DirectoryPath & IO.Path.DirectorySeparatorChar & "cleaner.exe"
 
                         If IO.File.Exists(cleanerx64) Then
-                            Dim cleaner64 As Process = New Process
-                            cleaner64 = Process.Start(cleanerx64, """" & strPreviousPath & """ """ & strAppData & """")
+                            Dim cleaner64 As Process = Process.Start(cleanerx64, """" & strPreviousPath & """ """ & strAppData & """")
                             cleaner64.WaitForExit()
                         End If
 
@@ -568,9 +564,7 @@ Public Class frmPre
 
                     Dim fileCleanerX64 As String = szPath & "cleaner.exe"
                     If IO.File.Exists(fileCleanerX64) Then
-                        Dim procCleaner As Process = New Process
-
-                        procCleaner = Process.Start(fileCleanerX64, """" & strPreviousPath & """ """ & strAppData & """")
+                        Dim procCleaner As Process = Process.Start(fileCleanerX64, """" & strPreviousPath & """ """ & strAppData & """")
                         procCleaner.WaitForExit()
                     End If
                 End If
@@ -644,14 +638,14 @@ Public Class frmPre
                         fileName = fileName & IO.Path.DirectorySeparatorChar
                     End If
 
-                    If My.Computer.FileSystem.FileExists(fileName & str(1)) Then
+                    If My.Computer.FileSystem.FileExists(fileName & szFiles(1)) Then
                         Try
-                            My.Computer.FileSystem.DeleteFile(fileName & str(1))
+                            My.Computer.FileSystem.DeleteFile(fileName & szFiles(1))
                             My.Application.DoEvents()
                             My.Computer.FileSystem.DeleteDirectory(fileName, Microsoft.VisualBasic.FileIO.DeleteDirectoryOption.DeleteAllContents)
                         Catch ex As Exception
 
-                            szPathToDelete = fileName & str(1)
+                            szPathToDelete = fileName & szFiles(1)
 
                             MoveFileEx(szPathToDelete, Nothing, MOVEFILE_DELAY_UNTIL_REBOOT)
 
@@ -666,20 +660,20 @@ Public Class frmPre
         End If
 
         Try
-            My.Computer.FileSystem.DeleteFile(szPath & str(2))
-            My.Computer.FileSystem.DeleteFile(szPath & str(3))
-            My.Computer.FileSystem.DeleteFile(szPath & str(4))
-            My.Computer.FileSystem.DeleteFile(szPath & str(6))
-            My.Computer.FileSystem.DeleteFile(szPath & str(7))
-            My.Computer.FileSystem.DeleteFile(szPath & str(8))
-            My.Computer.FileSystem.DeleteFile(szPath & str(9))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(2))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(3))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(4))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(6))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(7))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(8))
+            My.Computer.FileSystem.DeleteFile(szPath & szFiles(9))
         Catch ex As Exception
         End Try
 
-        szNew = szPath & str(5)
+        szNew = szPath & szFiles(5)
         MoveFileEx(szNew, Nothing, MOVEFILE_DELAY_UNTIL_REBOOT)
 
-        szNew = szPath & str(0)
+        szNew = szPath & szFiles(0)
         MoveFileEx(szNew, Nothing, MOVEFILE_DELAY_UNTIL_REBOOT)
 
         szNew = Nothing
@@ -734,7 +728,7 @@ Public Class frmPre
 
         'attempt to clean up non-removable registry entries. We don't use a guid proper so the MSI cleanup doesn't remove all the entries.
 
-        If Not SZKey Is Nothing = True Then
+        If SZKey IsNot Nothing Then
             Try
                 DeleteRegistrySubkey(SZKey, "{B489E3A6-B50A-445A-9D13-66A8D262E7BA}")
             Catch ex As Exception
@@ -743,7 +737,7 @@ Public Class frmPre
         End If
 
         SZKey = HKLMRegKey.OpenSubKey("Software\Classes\Installer\Products", True)
-        If Not SZKey Is Nothing = True Then
+        If SZKey IsNot Nothing Then
             Try
                 DeleteRegistrySubkey(SZKey, "6A3E984BA05BA544D931668A2D267EAB")
             Catch ex As Exception
@@ -752,7 +746,7 @@ Public Class frmPre
         End If
 
         SZKey = HKLMRegKey.OpenSubKey("Software\Classes\Installer\UpgradeCodes", True)
-        If Not SZKey Is Nothing = True Then
+        If SZKey IsNot Nothing Then
             Try
                 DeleteRegistrySubkey(SZKey, "33C018A16D5B60748BB7AA05C7453051")
             Catch ex As Exception
@@ -761,7 +755,7 @@ Public Class frmPre
         End If
 
         SZKey = HKLMRegKey.OpenSubKey("Software\Classes\Installer\Assemblies", True)
-        If Not SZKey Is Nothing = True Then
+        If SZKey IsNot Nothing Then
             Try
                 SZKey.DeleteSubKey("C:|Program Files|Tortetro|Windows Search index analyzer|IxsaLin.dll", False)
                 SZKey.DeleteSubKey("C:|Program Files|Tortetro|Windows Search index analyzer|SybeVik.dll", False)
@@ -777,7 +771,7 @@ Public Class frmPre
 
 
         SZKey = HKLMRegKey.OpenSubKey("Software\Classes\Installer\Features", True)
-        If Not SZKey Is Nothing = True Then
+        If SZKey IsNot Nothing Then
             Try
                 DeleteRegistrySubkey(SZKey, "6A3E984BA05BA544D931668A2D267EAB")
             Catch ex As Exception
@@ -836,10 +830,10 @@ Public Class frmPre
         openKey.DeleteSubKey(subKeyName, False)
 
     End Sub
-    Private Function GetFileVersion(ByVal strFile As String, ByRef ass As System.Reflection.Assembly) As Version
+    Private Function GetFileVersion(ByVal strFile As String, ByRef asm As System.Reflection.Assembly) As Version
         Try
-            ass = System.Reflection.Assembly.ReflectionOnlyLoadFrom(strFile)
-            Return ass.GetName.Version
+            asm = System.Reflection.Assembly.ReflectionOnlyLoadFrom(strFile)
+            Return asm.GetName.Version
         Catch ex As Exception
             Return Nothing
         End Try
@@ -862,12 +856,12 @@ Public Class frmPre
 
         ' Convert from simple enumeration type to the actual button flags
         '
-        If (CInt(iButtons) And CInt(VISTA_BUTTONS.CANCEL_BUTTON)) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_CANCEL_BUTTON
-        If (CInt(iButtons) And CInt(VISTA_BUTTONS.CLOSE_BUTTON)) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_CLOSE_BUTTON
-        If (CInt(iButtons) And CInt(VISTA_BUTTONS.NO_BUTTON)) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_NO_BUTTON
-        If (CInt(iButtons) And CInt(VISTA_BUTTONS.OK_BUTTON)) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_OK_BUTTON
-        If (CInt(iButtons) And CInt(VISTA_BUTTONS.RETRY_BUTTON)) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_RETRY_BUTTON
-        If (CInt(iButtons) And CInt(VISTA_BUTTONS.YES_BUTTON)) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_YES_BUTTON
+        If (iButtons And VISTA_BUTTONS.CANCEL_BUTTON) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_CANCEL_BUTTON
+        If (iButtons And VISTA_BUTTONS.CLOSE_BUTTON) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_CLOSE_BUTTON
+        If (iButtons And VISTA_BUTTONS.NO_BUTTON) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_NO_BUTTON
+        If (iButtons And VISTA_BUTTONS.OK_BUTTON) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_OK_BUTTON
+        If (iButtons And VISTA_BUTTONS.RETRY_BUTTON) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_RETRY_BUTTON
+        If (iButtons And VISTA_BUTTONS.YES_BUTTON) > 0 Then iCommonButtons = iCommonButtons Or TDCBF_YES_BUTTON
 
         iResult = TaskDialog(hWndParent, 0, szTitle, szHeading, szText, iCommonButtons, dwIcon, iButton)
 
